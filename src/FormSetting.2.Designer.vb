@@ -1,0 +1,55 @@
+Partial Class FormSetting
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControlAlgo As System.Windows.Forms.TabControl
+    Friend WithEvents TabPageAuto As System.Windows.Forms.TabPage
+    Friend WithEvents ButtonCancel As System.Windows.Forms.Button
+    Friend WithEvents ButtonDefault As System.Windows.Forms.Button
+    Friend WithEvents ButtonOk As System.Windows.Forms.Button
+    Friend WithEvents TabPageAbout As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBoxSetting As System.Windows.Forms.GroupBox
+    Friend WithEvents CheckBoxCheckBadBlock As System.Windows.Forms.CheckBox
+    Friend WithEvents LabelAbout As System.Windows.Forms.Label
+    Friend WithEvents GroupBoxAbout As System.Windows.Forms.GroupBox
+    Friend WithEvents txtAbout As System.Windows.Forms.RichTextBox
+    Friend WithEvents ComboSwByte As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelSw As System.Windows.Forms.Label
+    Friend WithEvents ComboSwBit As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelBadBlockMarkAddr As System.Windows.Forms.Label
+    Friend WithEvents LabelGoodBlocks As System.Windows.Forms.Label
+    Friend WithEvents LabelUserBlock As System.Windows.Forms.Label
+    Friend WithEvents LabelBadBlockMaxCound As System.Windows.Forms.Label
+    Friend WithEvents ComboBadBlockMaxCound As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboBadBlockMarkValue As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboBadBlockMarkAddr As System.Windows.Forms.ComboBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents ComboGoodBlockEnd As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboGoodBlockStart As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboUserBlockEnd As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboUserBlockStart As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelSelectSector As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents LabelReadMode As System.Windows.Forms.Label
+    Friend WithEvents ErrorProvider1 As System.Windows.Forms.ErrorProvider
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents LabelMass As System.Windows.Forms.Label
+    Friend WithEvents GroupBoxOptions As System.Windows.Forms.GroupBox
+    Friend WithEvents CheckBoxWriteBlankPage As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxAccessUserBlocks As System.Windows.Forms.CheckBox
+    Friend WithEvents LabelBadBlockMarkValue As System.Windows.Forms.Label
+    Friend WithEvents ButtonReProgramSetting As System.Windows.Forms.Button
+    Friend WithEvents GroupBoxFlow As System.Windows.Forms.GroupBox
+    Friend WithEvents FlowLayoutPanel1 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents PanelCheckId As System.Windows.Forms.Panel
+    Friend WithEvents LabelProNo As System.Windows.Forms.Label
+    Friend WithEvents CheckBoxCheckId As System.Windows.Forms.CheckBox
+    Friend WithEvents ComboBoxProNo As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboBoxAdNo As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelAdNo As System.Windows.Forms.Label
+    Friend WithEvents PanelBlank As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxBlank As System.Windows.Forms.CheckBox
+    Friend WithEvents ComboBoxBlankBlocks As System.Windows.Forms.ComboBox
+    Friend WithEvents RadioButtonBlankStop As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonBlankErase As System.Windows.Forms.RadioButton
+    Friend WithEvents PanelErase As System.Windows.Forms.Panel
+End Class
