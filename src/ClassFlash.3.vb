@@ -648,7 +648,7 @@ Label_Exit:
                 If mAppIni.SkipBadBlockMode = 2 Then
                     bok = VerifyNandAllBlocks(mAppIni.StopBySwapBits)
                 Else
-                    bok = VerifyNandAfterRead()
+                    bok = VerifyNand(mAppIni.AccessUserBlocks, True)
                 End If
             End If
             If bok Then

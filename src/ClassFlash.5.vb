@@ -7,8 +7,6 @@ Partial Friend Class ClassFlash
 
     '普通版的flash.dll功能函数
 
-    Private Property NandDriver As ClassDll
-
 #Region "---------------检测坏块"
     ''' <summary>
     ''' Scans one socket at a time. Each active bit of Report2.Md is selected alone and blocks are

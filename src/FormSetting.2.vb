@@ -33,6 +33,12 @@ Partial Public Class FormSetting
         End Set
     End Property
 
+    Public WriteOnly Property ShowType As String
+        Set(value As String)
+            mShowType = value
+        End Set
+    End Property
+
     Public WriteOnly Property Opt As gOptionStructure
         Set(ByVal Value As gOptionStructure)
             mOpt = Value

@@ -4,6 +4,14 @@ Partial Public Class FormSetting
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
+    ''' Fills the list of a box and shows the value, listed or not.
+    ''' </summary>
+    Private Sub SetComboBoxItems(ByVal combo As ComboBox, ByVal items() As String, ByVal value As String)
+        combo.Items.Clear()
+        combo.Items.AddRange(items)
+        combo.Text = value
+    End Sub
+    ''' <summary>
     ''' Two sets of settings share this page: the mass, auto and setting views use the plain fields,
     ''' and every other view (single steps) uses the *Once fields. Stored indexes are clamped before
     ''' they are assigned, because WinForms throws ArgumentOutOfRangeException when SelectedIndex is
@@ -219,7 +227,7 @@ Partial Public Class FormSetting
         ' A per-part bad-block limit is offered only when the first image file ends in ".SMT", in
         ' any case. When the box is disabled it is also cleared, so SaveAppIni stores False.
         If mOpt.FileName IsNot Nothing Then
-            If UCase(Right(mOpt.FileName(0), 4)) = ".SMT" Then
+            If UCase(Microsoft.VisualBasic.Right(mOpt.FileName(0), 4)) = ".SMT" Then
                 CheckBoxBadBlockMaxByPart.Enabled = True
             Else
                 CheckBoxBadBlockMaxByPart.Enabled = False

@@ -84,6 +84,11 @@ Partial Public Class FormSetting
     Dim mShowType As String
     ''' <summary>
     ''' Starts True, so the form begins in the busy state before any handler clears it.
+    ''' Reentrancy guard shared by all the handlers below. Setting a control's Checked, Text or
+    ''' SelectedIndex inside a handler raises that control's change event again. While mBusy is
+    ''' True, those nested events return without prompting, so a reverted choice is not confirmed a
+    ''' second time. It also means the preset buttons and the UID handler can change other options
+    ''' without those options' confirmations appearing.
     ''' </summary>
     Dim mBusy As Boolean = True
     Dim mAppIni As AppIniStructure

@@ -1,0 +1,16 @@
+Namespace My
+    ''' <summary>
+    ''' The application framework starts FormApp as the main form.
+    ''' </summary>
+    Partial Friend Class MyApplication
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.GALNEVIA.FormApp
+        End Sub
+    End Class
+End Namespace
