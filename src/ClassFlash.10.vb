@@ -201,8 +201,8 @@ Partial Friend Class ClassFlash
         Try
             Dim spj As Integer = mDev.SizeNand.Length
             ' The partition table lives in the buffer file numbered one past the last data area;
-            ' with two areas (buffer0, buffer1) it is buffer2.buf.
-            tmpFilePath = mOpt.BufferPath & "\buffer" & spj.ToString & ".buf"
+            ' with two areas (Buffer0, Buffer1) it is Buffer2.buf.
+            tmpFilePath = mOpt.BufferPath & "\Buffer" & spj.ToString & ".buf"
             If File.Exists(tmpFilePath) = False Then
                 reStr = Lang("文件不存在(EPT01)! 请打开有效的分区表文件... ", "The file does not exist(EPT01). Please open a valid Partition Table file. ")
                 Return False
@@ -372,7 +372,7 @@ Partial Friend Class ClassFlash
         For open = 0 To mDev.SizeNand.Length - 1 : SrcSizeAdd0(open) = mDev.SizeNand(open) : Next
         For open = 0 To mDev.SizeNand.Length - 1
             SrcDestSize = SrcSizeAdd0(open)
-            FileOut = New FileStream(mOpt.BufferPath & "\buffer" & open.ToString & ".buf", FileMode.OpenOrCreate, FileAccess.Write)
+            FileOut = New FileStream(mOpt.BufferPath & "\Buffer" & open.ToString & ".buf", FileMode.OpenOrCreate, FileAccess.Write)
             Try
                 ' Truncating first drops the old contents, then the file is extended to the full
                 ' area size. The extension is where a full disk fails, so that exception is

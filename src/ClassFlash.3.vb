@@ -474,7 +474,7 @@ Partial Class ClassFlash
             aBo = LoadPartTable()
         End If
         If aBo Then
-            AutoRun()
+            aBo = AutoRun()
         End If
         StopProgram(aBo)
     End Sub
@@ -589,6 +589,7 @@ Label_Exit:
         Report2.MassMode = False
         Dim q As Integer = mAppIni.AdNoOnce - 1
         If q < 0 Then q = 0
+        mAppIni.AdNoOnce = q + 1
         Report2.Md = (2 ^ q)
         Report2.MdStart = Report2.Md
         If (Report2.Md And mOpt.MdNc(Report2.AppId)) > 0 Then

@@ -409,7 +409,7 @@ N:
         Next
 
         '返回状态
-        If mOpt.MassMode Or Report2.OperByUpMain = "CheckId" Then
+        If Report2.MassMode Or Report2.OperByUpMain = "CheckId" Then
             If Report2.Md = 0 Then
                 ReportError("检查失败", "检查器件失败[ERD0FF]")
             Else

@@ -215,7 +215,6 @@ lblNext:
                         If BadBlockTable(m * ii + blk) = 0 Then
                             ba(m) = blk
                             addr(m) = blk * ub
-                            Exit For
                         Else
                             blockCurrent = blk
                             blocksBad(m).Add(Hex(blockCurrent))

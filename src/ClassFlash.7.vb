@@ -255,7 +255,7 @@ GoWrite:
                                 fsBuf.Close()
                                 Return False
                             End If
-                            Id = Id And (255 - GK)
+                            Id = Id And (255 - 2 ^ i)
                             If Id = 0 Then
                                 Exit Do
                             End If
@@ -315,7 +315,7 @@ GoWrite:
                                     fsBuf.Close()
                                     Return False
                                 End If
-                                Id = Id And (255 - GK)
+                                Id = Id And (255 - 2 ^ i)
                                 If Id = 0 Then
                                     Exit Do
                                 End If
@@ -371,7 +371,7 @@ GoWrite:
                                 fsBuf.Close()
                                 Return False
                             End If
-                            Id = Id And (255 - GK)
+                            Id = Id And (255 - 2 ^ i)
                             If Id = 0 Then
                                 Exit Do
                             End If

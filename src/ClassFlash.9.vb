@@ -697,7 +697,7 @@ Partial Class ClassFlash
 
                 info(0) = mDev.Manu & "," & mDev.Device & "," & "ReadNand" & "," & gp.ToString & "," & Hex(WholeCheckSum)
 
-                IO.File.WriteAllLines(mOpt.BufferPath & "\buffer0.par", info)
+                IO.File.WriteAllLines(mOpt.BufferPath & "\Buffer0.par", info)
             End If
 
             mOpt.ChecksumValue(0) = HexCheckSum(0, WholeCheckSum)

@@ -426,7 +426,7 @@ Public Class ClassApp
     End Property
     WriteOnly Property StopByAuto() As Boolean
         Set(ByVal value As Boolean)
-            clsFlash.StopByAuto = True
+            clsFlash.StopByAuto = value
         End Set
     End Property
     ReadOnly Property GetStopByAuto() As Boolean
@@ -538,7 +538,7 @@ Public Class ClassApp
                 clsFlash.MassProgram()
             Case "AutoProgram"
                 clsFlash.AutoProgram()
-            Case "CheckId"
+            Case "CheckId", "TestFlash"
                 clsFlash.CheckId()
             Case "ReadFlash"
                 clsFlash.ReadFlash()

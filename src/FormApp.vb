@@ -685,6 +685,7 @@ Partial Class FormApp
 
     Private Sub nudVCCE_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudVCCE.ValueChanged
         If Not mBusy Then
+            mOpt.Vcce = CInt(nudVCCE.Value * 1000)
             clsApp.Opt = mOpt
             clsDll.Opt = mOpt
             clsDll.SetOpt()
@@ -693,6 +694,7 @@ Partial Class FormApp
 
     Private Sub nudVCCQE_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudVCCQE.ValueChanged
         If Not mBusy Then
+            mOpt.Vccqe = CInt(nudVCCQE.Value * 1000)
             clsApp.Opt = mOpt
             clsDll.Opt = mOpt
             clsDll.SetOpt()
@@ -701,6 +703,7 @@ Partial Class FormApp
 
     Private Sub nudMA_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudMA.ValueChanged
         If Not mBusy Then
+            mOpt.MaxMa = CInt(nudMA.Value)
             clsApp.Opt = mOpt
             clsDll.Opt = mOpt
             clsDll.SetOpt()
@@ -776,7 +779,7 @@ Partial Class FormApp
 
     Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
         Dim FileName As String = "E:\随机数据.bin"
-        File.Copy(FileName, UP2013Module.ModuleDLL.gcBasePath & "\BUF\buffer0.buf", True)
+        File.Copy(FileName, UP2013Module.ModuleDLL.gcBasePath & "\BUF\Buffer0.buf", True)
         Call CreateFullPar()
         Call Pro("已经用 """ & FileName & """ 覆盖缓冲区0", Color.Blue)
     End Sub
