@@ -666,6 +666,7 @@ Label_Exit:
     ''' Blank-checks the sockets chosen by AdNoOnce, with optional ID and bad-block checks first.
     ''' </summary>
     Friend Sub BlankFlash()
+        ReDim BadBlockTable(mDev.SizeNandBlockSum(0) * 8 - 1)
         Dim bok As Boolean = OperStart()
         If bok Then bok = StartProgram(eVppRampTime.Vpp00ms, False)
         If bok Then
