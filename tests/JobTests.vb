@@ -44,8 +44,8 @@ Public Class JobTests
             App.FlashDoWork(oper)
             Return WaitLine(n, "总耗时")
         End Function
-        Public Function WaitLine(ByVal from As Integer, ByVal text As String) As String
-            Dim t As DateTime = DateTime.Now.AddSeconds(120)
+        Public Function WaitLine(ByVal from As Integer, ByVal text As String, Optional ByVal seconds As Integer = 120) As String
+            Dim t As DateTime = DateTime.Now.AddSeconds(seconds)
             While DateTime.Now < t
                 SyncLock Reports
                     For i As Integer = from To Reports.Count - 1
