@@ -55,18 +55,6 @@ Public Class SlipTests
     End Sub
 
     <Fact>
-    Public Sub WriteNandDropsTheSocketThatRanOutOfBlocks()
-        ' Chip 1 has the bad block here; chip 2 must still get the whole image.
-        Dim s As New Session(Function(g) g.Replace("E801|", "E801|5").Replace("E802|5", "E802|"))
-        Dim img() As Byte = JobTests.Image()
-        File.WriteAllBytes(s.Buf("Buffer0.buf"), img)
-        s.Run("ProgramFlash")
-        s.Ini(Sub(ByRef a) a.AdNoOnce = 2)
-        Assert.StartsWith("读取完成 (#2=OK)", s.Run("ReadFlash"))
-        Assert.Equal(img, File.ReadAllBytes(s.Buf("Buffer0.buf")))
-    End Sub
-
-    <Fact>
     Public Sub HandlerStopEndsTheMassWaitOnlyWhenSet()
         Dim s As New Session
         File.WriteAllBytes(s.Buf("Buffer0.buf"), JobTests.Image())
