@@ -9,7 +9,7 @@ Partial Class FormApp
     'API
     Private clsDll As New UP2013DLL.ClassDll
     WithEvents clsApp As New ClassApp
-    Private frmSetting As New FormSetting
+    Private WithEvents frmSetting As New FormSetting
     ''' <summary>
     ''' Highest index into the per-unit progress list. The Dev setter makes it 3 when Md is 4 and 7
     ''' otherwise, and ReportDoWork sizes its arrays from it, so Dev must be set before reports
@@ -50,7 +50,7 @@ Partial Class FormApp
         End Set
     End Property
 #Region "事件处理过程"
-    Friend Sub ReportApp(ByVal rep As String) Handles clsApp.ReportApp
+    Friend Sub ReportApp(ByVal rep As String) Handles clsApp.ReportApp, frmSetting.ReportApp
         ' BeginInvoke queues ReportDoWork on the UI thread without blocking the sender. Reports
         ' are handled in the order they were posted.
         Me.BeginInvoke(New VoidDelegate(AddressOf ReportDoWork), rep)

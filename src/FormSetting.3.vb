@@ -375,7 +375,7 @@ Partial Public Class FormSetting
         mAppIni.GoodBlockEnd(0) = CInt(ComboGoodBlockEnd.Text)
         ' "Each byte" is stored as -1.
         If ComboBadBlockMarkAddr.Text = "Each byte" Then mAppIni.BadBlockMarkAddr = -1 Else mAppIni.BadBlockMarkAddr = CInt(ComboBadBlockMarkAddr.Text)
-        If ComboBadBlockMarkValue.Text = "Non-FF" Then mAppIni.BadBlockMarkValue = -1 Else mAppIni.BadBlockMarkValue = CInt(ComboBadBlockMarkValue.Text)
+        If ComboBadBlockMarkValue.Text = "Non-FF" Then mAppIni.BadBlockMarkValue = -1 Else mAppIni.BadBlockMarkValue = CInt("&H" & ComboBadBlockMarkValue.Text)
         mAppIni.BadBlockMaxCound = CInt(ComboBadBlockMaxCound.Text)
         mAppIni.BadBlockMaxByPart = CheckBoxBadBlockMaxByPart.Checked
         '*********************************************************************************************************************

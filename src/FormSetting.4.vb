@@ -352,6 +352,84 @@ Partial Public Class FormSetting
 
     End Sub
 
+    Private Sub ButtonReProgramSetting_Click(sender As Object, e As EventArgs) Handles ButtonReProgramSetting.Click
+        If Not mBusy Then
+            mBusy = True
+            Dim s As String
+            s = "选择【" & ButtonReProgramSetting.Text & "】，后续的烧录将按照已有数据芯片(旧料)烧录设置进行：选择了〖擦除〗操作。"
+            Beep()
+            If Msg(s, "是否继续？") Then
+                ReportAlarm(s)
+                ' Chips that already hold data are erased instead of blank-checked.
+                CheckBoxCheckId.Checked = True
+                CheckBoxCheckBadBlock.Checked = True
+                CheckBoxBlank.Checked = False
+                CheckBoxErase.Checked = True
+                CheckBoxProgram.Checked = True
+                CheckBoxVerify.Checked = True
+                TabControlAlgo.SelectTab(TabPageAuto)
+
+            End If
+            mBusy = False
+        End If
+
+    End Sub
+
+    Private Sub ButtonSwBitBySetting_Click(sender As Object, e As EventArgs) Handles ButtonSwBitBySetting.Click
+        If Not mBusy Then
+            mBusy = True
+            Dim s As String
+            s = "选择【" & ButtonSwBitBySetting.Text & "】，" & LabelSw.Text & " = 0/" & ComboSwByte.Text & "，后续的操作将不允许比特反转，并启用芯片内部ECC功能。"
+            Beep()
+            If Msg(s, "是否继续？") Then
+                ReportAlarm(s)
+                ' With no bit flips allowed the chip's own ECC is used, as ReadAppIni does for 0 bit.
+                ComboSwBit.Text = "0"
+                CheckBoxIntEccEnable.Checked = True
+            End If
+            mBusy = False
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Each time the dialog opens: the ini is read afresh, the about page and the view filled.
+    ''' </summary>
+    Private Sub FormSetting_Load(sender As Object, e As EventArgs) Handles Me.Load
+        mOk = False
+        mBusy = True
+        ReadAppIni(False, mAppIni, mDev, mOpt, mAppIniFileName)
+        DisplayAppControl()
+        DisplayAppIni()
+    End Sub
+
+    ''' <summary>
+    ''' CheckAppIni reads the stored settings, so it runs before SaveAppIni; ReportSetting reads
+    ''' the saved ones, so it runs after.
+    ''' </summary>
+    Private Sub ButtonOk_Click(sender As Object, e As EventArgs) Handles ButtonOk.Click
+        If Not CheckAppIni() Then Exit Sub
+        SaveAppIni()
+        WriteAppIni(mAppIni, mAppIniFileName)
+        ReportSetting()
+        mOk = True
+        Me.Close()
+    End Sub
+
+    Private Sub ButtonCancel_Click(sender As Object, e As EventArgs) Handles ButtonCancel.Click
+        mOk = False
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the built-in defaults; they are saved only by OK.
+    ''' </summary>
+    Private Sub ButtonDefault_Click(sender As Object, e As EventArgs) Handles ButtonDefault.Click
+        mBusy = True
+        ReadAppIni(True, mAppIni, mDev, mOpt, mAppIniFileName)
+        DisplayAppIni()
+    End Sub
+
     Private Sub CheckBoxEraseCheckBadBlock_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxEraseCheckBadBlock.CheckedChanged
         If Not mBusy Then
             mBusy = True

@@ -162,10 +162,30 @@ Namespace UP2013Module
     ''' </summary>
     Public Module Msg
         Public Function Msg(ByVal text As String, ByVal question As String) As Boolean
-            Return MessageBox.Show(text & vbCrLf & question, question, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes
+            Using f As New FormMsg(text & vbCrLf & vbCrLf & question, True)
+                Return f.ShowDialog() = DialogResult.Yes
+            End Using
         End Function
         Public Sub MsgOk(ByVal text As String, ByVal title As String)
-            MessageBox.Show(text, title, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Using f As New FormMsg(text, False)
+                f.Text = title
+                f.ShowDialog()
+            End Using
         End Sub
     End Module
+    Public Class FormMsg
+        Inherits Form
+        Public ReadOnly ButtonYes As New Button With {.Left = 200, .Top = 130, .Width = 85}
+        Public ReadOnly ButtonNo As New Button With {.Text = "否", .Left = 290, .Top = 130, .Width = 85, .DialogResult = DialogResult.No}
+        Public Sub New(ByVal text As String, ByVal yesNo As Boolean)
+            ClientSize = New Size(385, 165)
+            FormBorderStyle = FormBorderStyle.FixedDialog
+            StartPosition = FormStartPosition.CenterParent
+            Controls.Add(New Label With {.Text = text, .Left = 10, .Top = 10, .Width = 365, .Height = 110})
+            ButtonYes.Text = If(yesNo, "是", "确定")
+            ButtonYes.DialogResult = If(yesNo, DialogResult.Yes, DialogResult.OK)
+            Controls.Add(ButtonYes)
+            If yesNo Then Controls.Add(ButtonNo)
+        End Sub
+    End Class
 End Namespace

@@ -5,7 +5,7 @@ Imports UP2013Module.ModuleDLL
 ''' <summary>
 ''' A fresh copy of the sample base folder for each test, made the programmer's base.
 ''' </summary>
-Public Class Base
+Friend Class Base
     Public Shared Function Fresh(Optional ByVal edit As Func(Of String, String) = Nothing) As String
         Dim src As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "base")
         Dim dst As String = Path.Combine(Path.GetTempPath(), "galnevia-" & Guid.NewGuid.ToString("N"))
@@ -32,5 +32,26 @@ Public Class Base
             Threading.Thread.Sleep(20)
         End While
         Return done()
+    End Function
+
+    ''' <summary>Once a window of type T is shown (a dialog that blocks the caller), acts on it.</summary>
+    Public Shared Sub OnDialog(Of T As Form)(ByVal act As Action(Of T))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim d As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible)
+                                   If d Is Nothing Then Return
+                                   timer.Stop()
+                                   act(d)
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Starts the main window as the program does and waits for the connect.</summary>
+    Public Shared Function StartApp() As GALNEVIA.FormApp
+        Fresh()
+        Dim f As New GALNEVIA.FormApp
+        f.Show()
+        Assert.True(WaitFor(Function() f.txtInfo.Text.Contains("准备就绪")), f.txtInfo.Text)
+        Return f
     End Function
 End Class

@@ -3,10 +3,7 @@ Imports GALNEVIA
 Public Class FormAppTests
     <Fact>
     Public Sub StartConnectsToTheProgrammer()
-        Base.Fresh()
-        Dim f As New FormApp
-        f.Show()
-        Assert.True(Base.WaitFor(Function() f.txtInfo.Text.Contains("准备就绪")), f.txtInfo.Text)
+        Dim f As FormApp = Base.StartApp()
         Assert.Contains("F50D1G41SIM", f.txtDevice.Text)
         Assert.Contains("找到编程器", f.txtInfo.Text)
         Assert.Contains("找到适配器1", f.txtInfo.Text)
