@@ -442,7 +442,7 @@ Partial Class FormApp
         'FileSystemWatcher1
         '
         Me.FileSystemWatcher1.EnableRaisingEvents = True
-        Me.FileSystemWatcher1.Filter = "*.dat"
+        Me.FileSystemWatcher1.Filter = "*.DAT"
         Me.FileSystemWatcher1.NotifyFilter = CType(System.IO.NotifyFilters.LastWrite, System.IO.NotifyFilters)
         Me.FileSystemWatcher1.SynchronizingObject = Me
         '

@@ -1,5 +1,6 @@
-' Stand-in for the USB library CyUSB (not to be had): one attached programmer. There is no
-' hot-plug here; Remove and Attach raise the events when a caller asks for them.
+' Stand-in for the USB library CyUSB (not to be had): one programmer on the bus, seen by every
+' device list. There is no hot-plug here; Remove and Attach take the programmer off the bus and
+' put it back, and raise the events, when a caller asks for them.
 Namespace CyUSB
     Public Class CyConst
         Public Const DEVICES_CYUSB As Byte = 1
@@ -10,26 +11,35 @@ Namespace CyUSB
     Public Class USBDeviceList
         Public Event DeviceAttached As EventHandler
         Public Event DeviceRemoved As EventHandler
-        Private ReadOnly mDevices As New List(Of USBDevice) From {New USBDevice}
+        Private Shared ReadOnly mLists As New List(Of USBDeviceList)
+        Private Shared mAttached As Boolean = True
         Public Sub New(ByVal deviceMask As Byte)
+            mLists.Add(Me)
         End Sub
         Public ReadOnly Property Count As Integer
             Get
-                Return mDevices.Count
+                Return If(mAttached, 1, 0)
             End Get
         End Property
         Default Public ReadOnly Property Item(ByVal index As Integer) As USBDevice
             Get
-                Return mDevices(index)
+                Return New USBDevice
             End Get
         End Property
-        Public Sub Remove()
-            mDevices.Clear()
-            RaiseEvent DeviceRemoved(Me, EventArgs.Empty)
+        Private Sub Raise(ByVal attached As Boolean)
+            If attached Then RaiseEvent DeviceAttached(Me, EventArgs.Empty) Else RaiseEvent DeviceRemoved(Me, EventArgs.Empty)
         End Sub
-        Public Sub Attach()
-            If mDevices.Count = 0 Then mDevices.Add(New USBDevice)
-            RaiseEvent DeviceAttached(Me, EventArgs.Empty)
+        Public Shared Sub Remove()
+            mAttached = False
+            For Each l As USBDeviceList In mLists.ToArray
+                l.Raise(False)
+            Next
+        End Sub
+        Public Shared Sub Attach()
+            mAttached = True
+            For Each l As USBDeviceList In mLists.ToArray
+                l.Raise(True)
+            Next
         End Sub
     End Class
 End Namespace

@@ -7,11 +7,11 @@ Namespace UP2013EDIT
     Public Class FormEdit
         Inherits Form
         Private mOpt As gOptionStructure
-        Friend WithEvents NumericBuffer As New NumericUpDown With {.Left = 10, .Top = 10, .Width = 50, .Maximum = 8}
-        Friend WithEvents TextFile As New TextBox With {.Left = 70, .Top = 10, .Width = 250}
-        Friend WithEvents ButtonBrowse As New Button With {.Text = "...", .Left = 325, .Top = 9, .Width = 30}
-        Friend WithEvents ButtonLoad As New Button With {.Text = "载入", .Left = 10, .Top = 45, .Width = 90}
-        Friend WithEvents ButtonClose As New Button With {.Text = "关闭", .Left = 110, .Top = 45, .Width = 90}
+        Public WithEvents NumericBuffer As New NumericUpDown With {.Left = 10, .Top = 10, .Width = 50, .Maximum = 8}
+        Public WithEvents TextFile As New TextBox With {.Left = 70, .Top = 10, .Width = 250}
+        Public WithEvents ButtonBrowse As New Button With {.Text = "...", .Left = 325, .Top = 9, .Width = 30}
+        Public WithEvents ButtonLoad As New Button With {.Text = "载入", .Left = 10, .Top = 45, .Width = 90}
+        Public WithEvents ButtonClose As New Button With {.Text = "关闭", .Left = 110, .Top = 45, .Width = 90}
         Public BufferChanged(8) As Boolean
 
         Public Sub New()

@@ -6,9 +6,10 @@ Namespace UP2013TOUCH
     Public Class FormTouch
         Inherits Form
         Private mOk As Boolean
+        Private mCancelPressed As Boolean
         Private ReadOnly mSockets(8) As Label
-        Friend WithEvents ButtonOk As New Button With {.Text = "忽略", .Left = 10, .Top = 80, .Width = 90}
-        Friend WithEvents ButtonCancel As New Button With {.Text = "取消", .Left = 110, .Top = 80, .Width = 90}
+        Public WithEvents ButtonOk As New Button With {.Text = "忽略", .Left = 10, .Top = 80, .Width = 90}
+        Public WithEvents ButtonCancel As New Button With {.Text = "取消", .Left = 110, .Top = 80, .Width = 90}
 
         Public Sub New()
             Text = "Touch"
@@ -34,8 +35,15 @@ Namespace UP2013TOUCH
             Set(ByVal value As gOptionStructure)
             End Set
         End Property
-        ''' <summary>ts: four characters a socket, FFFF in contact; a tenth group FFFF ends the wait.</summary>
+        ''' <summary>
+        ''' ts: four characters a socket, FFFF in contact; a tenth group FFFF ends the wait. The
+        ''' caller clears Cancel before each call and reads it after, so a press shows up here.
+        ''' </summary>
         Public Sub Display(ByVal ts As String)
+            If mCancelPressed Then
+                mCancelPressed = False
+                Cancel = True
+            End If
             If ts Is Nothing OrElse ts.Length < 36 Then Return
             For i As Integer = 0 To 8
                 Dim ok As Boolean = ts.Substring(4 * i, 4) = "FFFF"
@@ -53,7 +61,7 @@ Namespace UP2013TOUCH
             Hide()
         End Sub
         Private Sub ButtonCancel_Click(sender As Object, e As EventArgs) Handles ButtonCancel.Click
-            Cancel = True
+            mCancelPressed = True
             Hide()
         End Sub
     End Class
