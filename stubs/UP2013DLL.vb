@@ -246,7 +246,6 @@ Namespace UP2013DLL
         Public Event ReportDll(ByVal rep As String)
         Private mDev As gDeviceStructure
         Private mOpt As gOptionStructure
-        Private mCancel As Boolean
 
         Public Property Dev As gDeviceStructure
             Get
@@ -264,9 +263,9 @@ Namespace UP2013DLL
                 mOpt = value
             End Set
         End Property
+        ''' <summary>A user cancel is the caller's own; the driver answers cancel only for a lost link.</summary>
         Public WriteOnly Property Cancel As Boolean
             Set(ByVal value As Boolean)
-                mCancel = value
             End Set
         End Property
 
