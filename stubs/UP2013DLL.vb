@@ -123,8 +123,6 @@ Namespace UP2013DLL
         ''' </summary>
         Friend Sub Walk(ByVal dev As gDeviceStructure, ByVal addr As Long, ByVal len As Integer, ByVal blockLen As Long, ByVal pageLen As Long, ByVal act As Action(Of Long, Integer, Integer))
             Dim physPage As Long = dev.SizeNandPage(0), physBlock As Long = dev.SizeNandBlock(0)
-            If pageLen <= 0 Then pageLen = physPage
-            If blockLen <= 0 Then blockLen = pageLen * (physBlock \ physPage)
             Dim i As Integer = 0
             While i < len
                 Dim a As Long = addr + i
