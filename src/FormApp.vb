@@ -471,7 +471,7 @@ Partial Class FormApp
         mOpt.AppId = 0
 
 
-        ' Nothing in this form sets Master back, so it stays True for later dialogs.
+        ' Master holds for this showing only: the dialog sets it back when it closes.
         frmSetting.Master = True
         If CheckBoxAlarm.Checked = True Then
             frmSetting.ShowType = "AutoProgram"

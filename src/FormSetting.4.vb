@@ -404,6 +404,17 @@ Partial Public Class FormSetting
     End Sub
 
     ''' <summary>
+    ''' The 烧录设置 group is open only to the master; each showing is granted by its caller.
+    ''' </summary>
+    Private Sub FormSetting_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        GroupBoxSetting.Enabled = mMaster
+    End Sub
+
+    Private Sub FormSetting_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        mMaster = False
+    End Sub
+
+    ''' <summary>
     ''' CheckAppIni reads the stored settings, so it runs before SaveAppIni; ReportSetting reads
     ''' the saved ones, so it runs after.
     ''' </summary>

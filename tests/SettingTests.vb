@@ -91,8 +91,6 @@ Public Class SettingTests
                    End Sub)
         Assert.True(IniHas("Blank=False") And IniHas("EraseAll=False") And IniHas("Program=False") And IniHas("Verify=True"))
         Setting(f, Sub(d)
-                       ' The designer leaves this group disabled; the button works once it is enabled.
-                       d.GroupBoxSetting.Enabled = True
                        Preset(d.ButtonSwBitBySetting)
                        d.ButtonOk.PerformClick()
                    End Sub)
