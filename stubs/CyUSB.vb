@@ -30,15 +30,15 @@ Namespace CyUSB
             If attached Then RaiseEvent DeviceAttached(Me, EventArgs.Empty) Else RaiseEvent DeviceRemoved(Me, EventArgs.Empty)
         End Sub
         Public Shared Sub Remove()
-            mAttached = False
-            For Each l As USBDeviceList In mLists.ToArray
-                l.Raise(False)
-            Next
+            Plug(False)
         End Sub
         Public Shared Sub Attach()
-            mAttached = True
+            Plug(True)
+        End Sub
+        Private Shared Sub Plug(ByVal attached As Boolean)
+            mAttached = attached
             For Each l As USBDeviceList In mLists.ToArray
-                l.Raise(True)
+                l.Raise(attached)
             Next
         End Sub
     End Class
