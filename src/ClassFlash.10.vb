@@ -102,7 +102,7 @@ Partial Friend Class ClassFlash
             FileBuf.Close()
             ' The rate is whole megabytes, rounded down, divided by the seconds since
             ' Report2.Times.
-            nowStr = ", 访问共:" & AllBlockCount.ToString & "块" & ", 速率:" & Format((AllBlock * AllBlockCount \ 1048576) / ((My.Computer.Clock.TickCount - Report2.Times) / 1000.0!), "#0.00") & "MB/s"
+            nowStr = ", 访问共:" & EffectCount.ToString & "块" & ", 速率:" & Format((CLng(AllBlock) * EffectCount \ 1048576) / ((My.Computer.Clock.TickCount - Report2.Times) / 1000.0!), "#0.00") & "MB/s"
             ReportSuccess(Lang("校验成功", "Verify success"), Lang("校验器件成功", "Verify device success.") & nowStr)
             Return True
         Catch exc As Exception

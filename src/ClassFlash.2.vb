@@ -509,9 +509,8 @@ Partial Friend Class ClassFlash
                         If mMdStopByNgCont(ii) >= ngContMax Then
                             Report2.MdNc = Report2.MdNc Or bit
                             Report2.Md = Report2.Md And (255 - bit)
-                            Lang("连续NG抛料超过指定次数: " & ngContMax & " (ENG008)！自动禁用适配器Socket#" & (ii + 1), _
-                                "Continuous NG more than the specified number of times """ & ngContMax & """ (ENG008)！Automatically disable adapter Socket#" & (ii + 1))
-                            ReportError(ii, Lang("禁用座头", "Error Mass"), "")
+                            ReportError(ii, Lang("禁用座头", "Error Mass"), Lang("连续NG抛料超过指定次数: " & ngContMax & " (ENG008)！自动禁用适配器Socket#" & (ii + 1), _
+                                "Continuous NG more than the specified number of times """ & ngContMax & """ (ENG008)！Automatically disable adapter Socket#" & (ii + 1)))
                         End If
                     End If
                 End If

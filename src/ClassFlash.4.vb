@@ -168,7 +168,7 @@ Partial Friend Class ClassFlash
             Else
                 tRtn = CheckNandBadBlockMd()
             End If
-            tRtn = SpiNandUnlock(Report2.Md, mAppIni.IntEccEnable)
+            If tRtn Then tRtn = SpiNandUnlock(Report2.Md, mAppIni.IntEccEnable)
         End If
 
         StopProgram(tRtn)

@@ -27,7 +27,7 @@ Partial Friend Class ClassFlash
 
         '设置超时时间
         Tm = mOpt.PulseNand * mDev.SizeNandBlock(0) \ 20000 + 3000
-        d = NandDriver.SetTimeout(mOpt.PulseNand, mOpt.TimeOutNand, 1000)
+        d = NandDriver.SetTimeout(mOpt.PulseNand, mOpt.TimeOutNand, Tm)
 
         d = NandDriver.SetMd(Report2.Md)
 
@@ -344,6 +344,10 @@ Partial Friend Class ClassFlash
                     '下一个行地址
                     If tbp = Sblock Then Exit Do
                     blk = blk + 1
+                    For i = 0 To mDev.Md - 1
+                        tbv(i) = blk
+                        tb(i) = blk * Sb
+                    Next
 
                 Loop Until blk = Sblock
 
@@ -753,6 +757,11 @@ Partial Friend Class ClassFlash
                             tb(i) = CLng(j) * bbL
                             e = NandDriver.WriteNand(w, tb, bbL, bbp, k, Report2.Rmd)
                             If isCancel(e, "ECM000") Then Return False
+                            If e <> gRes.KR_OK Then
+                                Report2.Md = 0
+                                ReportError(Lang("擦除失败", "Erase Failed"), Lang("擦除器件失败", "Erase device failed") & "(EED003)")
+                                Return False
+                            End If
                         Next
                     End If
                 End If

@@ -89,8 +89,8 @@ Partial Friend Class ClassFlash
                 For i = 0 To mDev.Md - 1
                     AdrsBuffer32(i) = 0
                     AdrsBuffer(i) = DaIn
-                    AdrsFlash(i) = DaIn * SizeNandBlock
-                    AdrsFlash(i) = DaIn * SizeNandBlock
+                    AdrsFlash(i) = CLng(DaIn) * SizeNandBlock
+                    AdrsFlash(i) = CLng(DaIn) * SizeNandBlock
                 Next
                 Dim goNext As Boolean = True
                 Do
@@ -111,8 +111,8 @@ Partial Friend Class ClassFlash
                                     Continue For
                                 End If
                                 CeAddr = CInt(AdrsBuffer(i))
-                                AdrsFlash(i) = CeAddr * SizeNandBlock
-                                AdrsFlash(i) = CeAddr * CEM
+                                AdrsFlash(i) = CLng(CeAddr) * SizeNandBlock
+                                AdrsFlash(i) = CLng(CeAddr) * CEM
                                 If BadBlockTable(i * SizeNandBlockSum + CeAddr) > 0 Then
                                     Id = Id And (255 - GK)
                                     AdrsBuffer32(i) += 1
@@ -138,7 +138,6 @@ Partial Friend Class ClassFlash
                                         fsBuf.Close()
                                         Return False
                                     End If
-                                    Exit For
                                 End If
                             Next
                         Case Else
@@ -151,8 +150,8 @@ Partial Friend Class ClassFlash
                                 For CeAddr = CeAddr0 To StarIn
                                     If BadBlockTable(i * SizeNandBlockSum + CeAddr) = 0 Then
                                         AdrsBuffer(i) = CeAddr
-                                        AdrsFlash(i) = CeAddr * SizeNandBlock
-                                        AdrsFlash(i) = CeAddr * CEM
+                                        AdrsFlash(i) = CLng(CeAddr) * SizeNandBlock
+                                        AdrsFlash(i) = CLng(CeAddr) * CEM
                                         Exit For
                                     End If
                                     AdrsBuffer32(i) += 1

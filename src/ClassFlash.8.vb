@@ -113,11 +113,13 @@ Partial Class ClassFlash
                                 End If
                             Next
 
-                            rrmd = rrmd Or dd
-                            bbNew(i).Add(Hex(addrBlock(i)))
-                            ' The table holds blockSum entries per socket, indexed socket *
-                            ' blockSum + block.
-                            BadBlockTable(i * blockSum + addrBlock(i)) = 1
+                            If md And dd Then
+                                rrmd = rrmd Or dd
+                                bbNew(i).Add(Hex(addrBlock(i)))
+                                ' The table holds blockSum entries per socket, indexed socket *
+                                ' blockSum + block.
+                                BadBlockTable(i * blockSum + addrBlock(i)) = 1
+                            End If
                         End If
                     End If
                 End If
@@ -152,9 +154,11 @@ Partial Class ClassFlash
         Dim mainSize As Integer = CInt(mDev.SizeNandMain(ce))
         Dim pageSum As Integer = blockSize \ pageSize
         Dim blockSum As Integer = mDev.SizeNandBlockSum(ce) '一片上的块数
-        ' A zero spare size is taken as 64 bytes here, whatever the main size.
+        ' A zero spare size is taken as 128 bytes for main pages of 4096 or more, else 64, as in
+        ' WriteNandBadBlockMark.
         If mDev.SizeNandSpare(ce) = 0 Then
-            pageSize = pageSize + 64
+            If mainSize >= 4096 Then : pageSize = pageSize + 128
+            Else : pageSize = pageSize + 64 : End If
             blockSize = pageSize * pageSum
         End If
 
@@ -174,7 +178,10 @@ Partial Class ClassFlash
                 End If
             Next
         Next
-        If bd = 0 Then Return True
+        If bd = 0 Then
+            If mAppIni.IntEccEnable Then SpiNandUnlock(Report2.Md, True)
+            Return True
+        End If
         ReportStart(Lang("正在校验", "Programing"), "正在检测器件坏块" & CalcAdNo(Report2.Md, False) & " ...")
         ' Uses the block size from mDev, not the adjusted one, e.g. PulseNand 100 and block 131072
         ' give 13107200 \ 20000 + 3000 = 3655.
@@ -195,8 +202,8 @@ Partial Class ClassFlash
                 ' Each socket is handled alone through SetMd(dd), block by block.
                 If (Report2.Md And dd) <> 0 AndAlso BadBlockTable(i * blockSum + bLast) > 0 Then
                     bd = bd Or dd
-                    addrBad(i) = bLast * blockSize
-                    ReportAlarm("适配器#" & (i + 1).ToString & ": 检测/标志坏块 " & bLast & "(" & Hex(bLast) & "h), 地址 " & Hex(bLast * blockSize \ (bw \ 8)) & "h(x" & bw.ToString & ")", False)
+                    addrBad(i) = CLng(bLast) * blockSize
+                    ReportAlarm("适配器#" & (i + 1).ToString & ": 检测/标志坏块 " & bLast & "(" & Hex(bLast) & "h), 地址 " & Hex(CLng(bLast) * blockSize \ (bw \ 8)) & "h(x" & bw.ToString & ")", False)
                     NandDriver.SetMd(dd)
                     NandDriver.op(20, CInt(2 ^ ce))
                     re = NandDriver.EraseNandBlock(bLast, 1, blockSize, pageSize, dd, bufS, bufR)
@@ -211,7 +218,7 @@ Partial Class ClassFlash
                     If isCancel(re, "ECM016") Then Return False
                     If re <> gRes.gResOK Then '出错
                         Report2.Md = (Report2.Md And (&HFF - dd))
-                        ReportError(i, "", "适配器#" & (i + 1).ToString & ": 检测/标志坏块错误(EBB03), 在块 " & bLast & "(" & Hex(bLast) & "h), 地址 " & Hex(bLast * blockSize \ (bw \ 8)) & "h(x" & bw.ToString & ")")
+                        ReportError(i, "", "适配器#" & (i + 1).ToString & ": 检测/标志坏块错误(EBB03), 在块 " & bLast & "(" & Hex(bLast) & "h), 地址 " & Hex(CLng(bLast) * blockSize \ (bw \ 8)) & "h(x" & bw.ToString & ")")
                         ' The job stops once the last socket is dropped.
                         If Report2.Md = 0 Then : ReportError("编程失败", "编程器件失败(EBB04)") : Return False : End If
                     End If
@@ -238,7 +245,7 @@ Partial Class ClassFlash
                     End If
                     If okFlag = False Then
                         Report2.Md = (Report2.Md And (&HFF - dd))
-                        ReportError(i, "", "适配器#" & (i + 1).ToString & ": 标志坏块错误(EBB05), 在块 " & bLast & "(" & Hex(bLast) & "h), 地址 " & Hex(bLast * blockSize \ (bw \ 8)) & "h(x" & bw.ToString & "), 0x" & Hex(addrM) & "=" & HexAll(bufM, 0, 2) & "h.")
+                        ReportError(i, "", "适配器#" & (i + 1).ToString & ": 标志坏块错误(EBB05), 在块 " & bLast & "(" & Hex(bLast) & "h), 地址 " & Hex(CLng(bLast) * blockSize \ (bw \ 8)) & "h(x" & bw.ToString & "), 0x" & Hex(addrM) & "=" & HexAll(bufM, 0, 2) & "h.")
                         If Report2.Md = 0 Then : ReportError("编程失败", "编程器件失败(EBB06)") : Return False : End If
                     End If
                 End If

@@ -195,7 +195,7 @@ Partial Class ClassFlash
                             If (Md And MdMask) Then
                                 ' 需要校验
                                 Mp = SourceAddress(LoopIndex)
-                                LastBlock(LoopIndex) = (Mp) * SizeNandBlock
+                                LastBlock(LoopIndex) = CLng(Mp) * SizeNandBlock
                                 ' BadBlockTable has one row of SizeNandBlockSum bytes per site,
                                 ' and nonzero means bad. For example, site 2 on a 1024-block chip
                                 ' reads block 5 at index 2053.
@@ -231,7 +231,6 @@ Partial Class ClassFlash
                                         fs.Close()
                                         Return False
                                     End If
-                                    Exit For
                                 End If
                             End If
                         Next
@@ -253,7 +252,7 @@ Partial Class ClassFlash
                                     ' 必须识备坏块，跳过识别
                                     If BadBlockTable(LoopIndex * SizeNandBlockSum + Mp) = 0 Then
                                         SourceAddress(LoopIndex) = Mp
-                                        LastBlock(LoopIndex) = (Mp) * SizeNandBlock
+                                        LastBlock(LoopIndex) = CLng(Mp) * SizeNandBlock
                                         Exit For
                                     End If
 
@@ -703,7 +702,7 @@ Partial Class ClassFlash
             mOpt.ChecksumValue(0) = HexCheckSum(0, WholeCheckSum)
             ReportAlarm("缓冲区校验码 " & mOpt.ChecksumValue(0), False)
 
-            ReportSuccess("读取完成", "已读取器件数据共:" & SizeNandBlockSum.ToString & "块, 速率:" & Format(SizeNandBlock * SizeNandBlockSum \ 1048576 / ((My.Computer.Clock.TickCount - Report2.Times) / 1000), "#0.00") & "MB/s")
+            ReportSuccess("读取完成", "已读取器件数据共:" & MaxLoopBlock.ToString & "块, 速率:" & Format(CLng(SizeNandBlock) * MaxLoopBlock \ 1048576 / ((My.Computer.Clock.TickCount - Report2.Times) / 1000), "#0.00") & "MB/s")
 
             Return True
         Catch ex As Exception

@@ -119,7 +119,7 @@ Partial Friend Class ClassFlash
                 Case "CheckId"
                     mOperByUpMain = Lang("检查", "Read")
                 Case "ReadFlash"
-                    mOperByUpMain = Lang("读取", "Program")
+                    mOperByUpMain = Lang("读取", "Read")
                 Case "EraseFlash"
                     mOperByUpMain = Lang("擦除", "Erase")
                 Case "BlankFlash"
@@ -146,8 +146,8 @@ Partial Friend Class ClassFlash
             Return mCancel
         End Get
         Set(ByVal Value As Boolean)
-            NandDriver.Cancel = True
-            mCancel = True
+            NandDriver.Cancel = Value
+            mCancel = Value
             mBusy = False
 
         End Set

@@ -185,7 +185,9 @@ Partial Friend Class ClassFlash
         NandDriver.Op(23, &HB0)
         NandDriver.Op(23, 0)
         NandDriver.Op(10, 1)
+        NandDriver.Op(10, 0)
         NandDriver.Op(23, 255)
+        NandDriver.Op(10, 1)
         Thread.Sleep(10)
 
         Return True
@@ -485,8 +487,8 @@ Public Class ClassApp
         Return True
     End Function
     ''' <summary>
-    ''' When skipped this returns False, while GetDat, GetOpt and GetAppIni return True. mDev is
-    ''' updated only on success.
+    ''' When skipped this returns True, like GetDat, GetOpt and GetAppIni. mDev is updated only on
+    ''' success.
     ''' </summary>
     Friend Function GetDev(ByVal force As Boolean) As Boolean
         If Not mAlreadyGetDev Or force Then
@@ -495,7 +497,7 @@ Public Class ClassApp
             If ret Then mDev = clsFlash.Dev
             Return ret
         End If
-        Return False
+        Return True
     End Function
     Friend Function GetOpt(ByVal force As Boolean) As Boolean
         If Not mAlreadyGetOpt Or force Then

@@ -340,6 +340,7 @@ Partial Class FormApp
             ' Only mOpt1 carries the first device's USB address, and it is what clsDll receives
             ' before dg(0) and rmi.
             mOpt1.UsbAddress = mUsbDeviceList(0).USBAddress
+            mOpt.UsbAddress = mOpt1.UsbAddress
             mOpt.AppId = 0
 
             clsDll.Dev = mDev

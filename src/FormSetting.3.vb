@@ -216,8 +216,8 @@ Partial Public Class FormSetting
         ComboGoodBlockStart.Text = mAppIni.GoodBlockStart(0).ToString
         ComboGoodBlockEnd.Text = mAppIni.GoodBlockEnd(0).ToString
         '*********************************************************************************************************************
-        If mAppIni.BadBlockMarkAddr < 512 Or mAppIni.BadBlockMarkAddr >= CInt(mDev.SizeNandPage(0)) Then mAppIni.BadBlockMarkAddr = mDev.SizeNandMain(0)
-        ComboBadBlockMarkAddr.Text = mAppIni.BadBlockMarkAddr.ToString
+        If mAppIni.BadBlockMarkAddr <> -1 And (mAppIni.BadBlockMarkAddr < 512 Or mAppIni.BadBlockMarkAddr >= CInt(mDev.SizeNandPage(0))) Then mAppIni.BadBlockMarkAddr = mDev.SizeNandMain(0)
+        If mAppIni.BadBlockMarkAddr = -1 Then ComboBadBlockMarkAddr.Text = "Each byte" Else ComboBadBlockMarkAddr.Text = mAppIni.BadBlockMarkAddr.ToString
         ' -1 means any non-FF byte marks a bad block. Values 0 to 255 are shown in hex, and
         ' anything else becomes 0.
         If mAppIni.BadBlockMarkValue < -1 Or mAppIni.BadBlockMarkValue >= &H100 Then mAppIni.BadBlockMarkValue = 0

@@ -276,6 +276,7 @@ Partial Public Class FormSetting
                     CheckBoxCheckBadBlock.Checked = True
                     CheckBoxProgramVerify.Checked = True
                 End If
+                CheckBoxCheckBadBlockByOne.Enabled = CheckBoxCheckBadBlock.Checked
             Else
                 If ComboBoxSkipBadBlockMode.SelectedIndex = 2 Then
                     CheckBoxProgramVerify.Checked = False
@@ -316,6 +317,9 @@ Partial Public Class FormSetting
                 CheckBoxBlank.Checked = True
                 ' The preset for new chips always stops on a non-blank chip and does not erase it.
                 RadioButtonBlankStop.Checked = True '所有空片都要检查
+                ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+                RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+                RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
                 CheckBoxErase.Checked = False
                 CheckBoxProgram.Checked = True
                 If Not CheckBoxVerify.Checked Then CheckBoxVerify.Checked = True
@@ -341,6 +345,9 @@ Partial Public Class FormSetting
                 CheckBoxCheckId.Checked = True
                 CheckBoxCheckBadBlock.Checked = True
                 CheckBoxBlank.Checked = False
+                ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+                RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+                RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
                 CheckBoxErase.Checked = False
                 CheckBoxProgram.Checked = False
                 CheckBoxVerify.Checked = True
@@ -364,6 +371,9 @@ Partial Public Class FormSetting
                 CheckBoxCheckId.Checked = True
                 CheckBoxCheckBadBlock.Checked = True
                 CheckBoxBlank.Checked = False
+                ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+                RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+                RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
                 CheckBoxErase.Checked = True
                 CheckBoxProgram.Checked = True
                 CheckBoxVerify.Checked = True

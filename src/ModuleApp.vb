@@ -525,7 +525,7 @@ Module ModuleApp
             Return True
         Catch ex As Exception
             MsgBox(ex.ToString)
-            Return True
+            Return False
         End Try
     End Function
 
@@ -580,7 +580,7 @@ Module ModuleApp
         For Each filePath In My.Computer.FileSystem.GetFiles(p, FileIO.SearchOption.SearchAllSubDirectories)
             s = Split(filePath, "\")
             If UCase(IO.Path.GetFileName(filePath)) = "BUFFER0.PAR" Then
-                s2 = Split(File.ReadAllLines(filePath)(0), ",")
+                s2 = Split(File.ReadAllLines(filePath).FirstOrDefault, ",")
                 ' The first line must have exactly 5 comma-separated fields, with "ScanMaster" in
                 ' the third. The fourth must equal cid unless cid is empty.
                 If s2.Length = 5 Then

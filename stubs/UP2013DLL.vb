@@ -479,13 +479,17 @@ Namespace UP2013DLL
             Return b
         End Function
 
-        ''' <summary>bbv(j) bit clear: block start+j is bad on that socket (mark byte not FF).</summary>
+        ''' <summary>
+        ''' bbv(j) bit clear: block start+j is bad on that socket (mark byte not FF; with markAddr
+        ''' -1, "each byte", any spare byte of the first page).
+        ''' </summary>
         Public Function CheckNandBadBlock(ByVal startBlock As Integer, ByVal count As Integer, ByVal bw As Integer, ByVal blockLen As Integer, ByVal pageLen As Integer, ByVal markAddr As Integer, ByVal md As Integer, ByVal bbv() As Byte) As gRes
+            Dim at As Integer = If(markAddr < 0, CInt(SimProgrammer.Dev.SizeNandMain(0)), markAddr)
             SyncLock SimProgrammer.Lock
                 For j As Integer = 0 To count - 1
                     bbv(j) = &HFF
                     For Each s As Integer In Sockets(md)
-                        If ReadChip(SimProgrammer.Chips(s), CLng(startBlock + j) * blockLen + markAddr, 1, blockLen, pageLen)(0) <> &HFF Then bbv(j) = bbv(j) And Not CByte(1 << s)
+                        If ReadChip(SimProgrammer.Chips(s), CLng(startBlock + j) * blockLen + at, If(markAddr < 0, pageLen - at, 1), blockLen, pageLen).Any(Function(b) b <> &HFF) Then bbv(j) = bbv(j) And Not CByte(1 << s)
                     Next
                 Next
             End SyncLock

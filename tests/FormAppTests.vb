@@ -106,5 +106,6 @@ Public Class FormAppTests
         Assert.Equal(1200, d.Opt.Vccqe)
         Assert.Equal(150, d.Opt.MaxMa)
         Assert.Equal(200, d.Opt.PulseNand)
+        Assert.Equal(New CyUSB.USBDevice().USBAddress, d.Opt.UsbAddress)
     End Sub
 End Class

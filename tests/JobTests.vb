@@ -111,6 +111,11 @@ Public Class JobTests
         Dim s As New Session(Function(g) g.Replace("E804|", "E804|3,9"))
         Assert.StartsWith("检查完成 (#1=OK, #2=OK, #3=OK, #4=NG", s.Run("CheckId"))
         Assert.Contains("适配器#4: 操作停止(ECB002)", s.Log)
+        ' With every chip over the limit the scan fails, and so does the check.
+        s = New Session(Function(g) g.Replace("E801|", "E801|3,9").Replace("E802|5", "E802|5,9").Replace("E803|", "E803|3,9").Replace("E804|", "E804|3,9"))
+        Assert.StartsWith("检查失败", s.Run("CheckId"))
+        Threading.Thread.Sleep(500)
+        Assert.DoesNotContain(s.Reports.ToArray, Function(r) r(1) = "GetOptFromApp")
     End Sub
 
     <Fact>
@@ -179,6 +184,35 @@ Public Class JobTests
         File.WriteAllText(Path.Combine(s.BasePath, "DAT", "G0.DAT"), File.ReadAllText(Path.Combine(s.BasePath, "DAT", "G0.DAT")).Replace("E803|", "E8FF|"))
         s.App.GetDat(True)
         Assert.StartsWith("校验完成 (#1=OK, #2=OK, #3=NG, #4=OK", s.Run("VerifyFlash"))
+    End Sub
+
+    <Fact>
+    Public Sub HardcopyDropsOnlyTheSocketOverItsPartLimit()
+        ' Every block is written where it stands; chip 2's bad block 5 is over a limit of 0.
+        Dim s As New Session
+        File.WriteAllBytes(s.Buf("Buffer0.buf"), Image())
+        s.Ini(Sub(ByRef a)
+                  a.SkipBadBlockMode = ModuleApp.gBadBlockMode.Hardcopy
+                  a.DataFileType = 3
+                  a.BadBlockMaxByPart = True
+              End Sub)
+        Assert.StartsWith("编程完成 (#1=OK, #2=NG, #3=OK, #4=OK", s.Run("ProgramFlash"))
+        Assert.StartsWith("校验完成 (#1=OK, #2=NG, #3=OK, #4=OK", s.Run("VerifyFlash"))
+    End Sub
+
+    <Fact>
+    Public Sub HardcopyReadOfTheUserBlocksCountsThem()
+        Dim s As New Session
+        File.WriteAllBytes(s.Buf("Buffer0.buf"), Image())
+        s.Run("ProgramFlash")
+        s.Ini(Sub(ByRef a)
+                  a.SkipBadBlockMode = ModuleApp.gBadBlockMode.Hardcopy
+                  a.AccessUserBlocks = True
+                  a.UserBlockEnd = 15
+              End Sub)
+        Assert.StartsWith("读取完成 (#1=OK)", s.Run("ReadFlash"))
+        Assert.Contains("已读取器件数据共:16块", s.Log)
+        Assert.Contains("访问共:16块", s.Log)
     End Sub
 
     <Fact>

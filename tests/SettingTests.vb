@@ -37,6 +37,10 @@ Public Class SettingTests
         File.WriteAllBytes(Path.Combine(Environment.GetEnvironmentVariable("GCBASEPATH"), "BUF", "Buffer0.buf"), JobTests.Image())
         f.tsbNormalAutoProgram.PerformClick()
         Assert.True(Base.WaitFor(Function() f.txtInfo.Text.Contains("烧录完成 (#2=OK)")), f.txtInfo.Text)
+        ' "Each byte" is kept as -1 through the next showing.
+        File.WriteAllText(IniFile, File.ReadAllText(IniFile).Replace("BadBlockMarkAddr=2048", "BadBlockMarkAddr=-1"))
+        Setting(f, Sub(d) d.ButtonOk.PerformClick())
+        Assert.True(IniHas("BadBlockMarkAddr=-1"))
     End Sub
 
     <Fact>
