@@ -230,14 +230,13 @@ Partial Public Class FormSetting
                 End If
             End If
 
-            ' The dependent controls follow the final checked state, after any revert caused by
-            ' the prompt.
-            ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
-            RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
-            RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
-
             mBusy = False
         End If
+        ' The dependent controls follow the final checked state, after any revert caused by the
+        ' prompt, and also when a preset sets the box while mBusy holds.
+        ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+        RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+        RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
 
 
     End Sub
@@ -317,9 +316,6 @@ Partial Public Class FormSetting
                 CheckBoxBlank.Checked = True
                 ' The preset for new chips always stops on a non-blank chip and does not erase it.
                 RadioButtonBlankStop.Checked = True '所有空片都要检查
-                ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
-                RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
-                RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
                 CheckBoxErase.Checked = False
                 CheckBoxProgram.Checked = True
                 If Not CheckBoxVerify.Checked Then CheckBoxVerify.Checked = True
@@ -345,9 +341,6 @@ Partial Public Class FormSetting
                 CheckBoxCheckId.Checked = True
                 CheckBoxCheckBadBlock.Checked = True
                 CheckBoxBlank.Checked = False
-                ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
-                RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
-                RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
                 CheckBoxErase.Checked = False
                 CheckBoxProgram.Checked = False
                 CheckBoxVerify.Checked = True
@@ -371,9 +364,6 @@ Partial Public Class FormSetting
                 CheckBoxCheckId.Checked = True
                 CheckBoxCheckBadBlock.Checked = True
                 CheckBoxBlank.Checked = False
-                ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
-                RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
-                RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
                 CheckBoxErase.Checked = True
                 CheckBoxProgram.Checked = True
                 CheckBoxVerify.Checked = True
