@@ -2,9 +2,9 @@ Imports GALNEVIA
 Imports Session = GALNEVIA.Tests.JobTests.Session
 
 ''' <summary>
-''' Slips on the job paths that gave a wrong result; each test failed before its mend.
+''' Rules that the jobs rest on, each through the job that relies on it.
 ''' </summary>
-Public Class SlipTests
+Public Class JobRuleTests
     Private Shared Function BlankImage(ByVal blocks As Integer) As Byte()
         Dim data(blocks * JobTests.BlockLen - 1) As Byte
         For i As Integer = 0 To data.Length - 1
