@@ -145,7 +145,7 @@ Partial Friend Class ClassFlash
     ''' call per batch and each returned byte is split by socket bit.
     ''' </summary>
     Private Function CheckNandBadBlockMd() As Boolean
-        Dim e, i, j, k As Integer, d As gRes, bb() As Long, bbv() As Byte
+        Dim e, i, k As Integer, d As gRes, bb() As Long, bbv() As Byte
         Dim bbAll() As ArrayList
         Dim bw As Integer, sa As Integer, sm As Integer, ss As Integer
         Dim si As Integer, sp As Integer, sb As Integer, sbp As Integer, sblock As Integer
@@ -610,7 +610,7 @@ Partial Friend Class ClassFlash
             Dim b As Integer
 
             '擦除每片nand
-            Dim tb(7) As Long, tbp As Integer, tbv(63) As Byte
+            Dim tb(7) As Long, tbv(63) As Byte
             ' bb gathers skipped blocks plus new failures for the final report; newBb holds only
             ' the new failures, which are the ones written below.
             Dim Mv(63) As Byte, bb(7) As ArrayList, newBb(7) As ArrayList

@@ -4,40 +4,6 @@ Imports UP2013Module
 
 Partial Class ClassFlash
 
-
-#Region "Fields"
-#Region "From mBuf"
-
-#End Region
-
-#Region "From mRep"
-
-#End Region
-
-#Region "From mDev"
-
-#End Region
-
-#Region "From mOpt"
-
-#End Region
-
-#Region "From mAppIni"
-
-#End Region
-
-#Region "From mPart"
-
-#End Region
-
-#Region "From mDBT_Count"
-
-#End Region
-
-#End Region
-
-#Region "Methods"
-#Region "From seq-nand"
 #Region "VerifyNand"
     Private Function VerifyNand(ByVal AccessUserBlocks As Boolean, ByVal SpareDataWithEcc As Boolean) As Boolean
         Dim PLBar As Integer
@@ -56,16 +22,12 @@ Partial Class ClassFlash
         ' Only devices typed "NAND" select chip enable 0. Other types skip this call.
         If UCase(mDev.types) = "NAND" Then Res = NandDriver.SelectCeNand(0)
 
-        Dim Length As Integer                     ' 写入长度
         Dim LoopIndex As Integer              ' 循环因子
         Dim Md As Integer
         Dim Mp As Integer
-        Dim LoopCount As Integer                     ' 循环次数
         Dim LastProg As Integer                     ' 当前进度
         Dim Prog As Integer                     ' 进度
         Dim MdMask As Integer
-        Dim MBuf() As Byte                            ' 主数据码
-        Dim SBuf() As Byte                            ' 备用数据码
         Dim BwNand As Integer                     ' 位宽
         Dim SizeNandMain As Integer                     ' NAND主数据区大小（字节数）
         Dim SizeNandSpare As Integer                     ' NAND备用数据区大小（字节数）
@@ -73,16 +35,13 @@ Partial Class ClassFlash
         Dim SizeNandBlock As Integer                     ' 块大小
         Dim SizeNandBlockSum As Integer                     ' 总块数
         Dim BlockSizePage As Integer                     ' 块内页数
-        Dim Rmd As Integer                     ' 校验失败的器件号
         Dim i As Integer
         Dim DataLength As Long
-        Dim RmdTotal As Integer
         Dim WorkingBuffer(SizeNandBlock - 1) As Byte
         Dim MorSBuf(SizeNandPage - 1) As Byte                          ' 主数据加备用数据码
         Dim LastBlock(mDev.Md - 1) As Long                     ' 读取的最后页
         Dim SourceAddress(mDev.Md - 1) As Long                 ' 每个芯片的Limit起始地址
         Dim SourceChecksum(mDev.Md - 1) As Long
-        Dim CompleteMd As Integer
         Dim ErrorBadBlock(mDev.Md - 1) As Integer     ' 错误的坏块数
 
         ' 校验错误时的，错误的块
@@ -94,7 +53,6 @@ Partial Class ClassFlash
         Dim SwByte As Integer                      ' 用于字节比较法的字节号
         Dim SwBit As Integer                      ' 开关位逻辑
         Dim curBufferBlock As Integer
-        Dim index_i_md As Integer
 
         For i = 0 To mDev.Md - 1
             Rerr_BadBlocks(i) = New ArrayList
@@ -129,9 +87,7 @@ Partial Class ClassFlash
                 Dim Pfirst As Integer
                 Dim Plen As Integer
                 Dim Pblank As Integer
-                Dim Pres As Integer
                 Dim Pmax As Integer     ' 允许的最大坏块数目
-                Dim Pstop As Integer
 
                 Pfirst = mPart(6 * i)                  ' 起始块号
                 Plen = mPart(1 + 6 * i)                  ' 校验长度（末块号）
@@ -185,7 +141,7 @@ Partial Class ClassFlash
 
                     ' 2013.01.07
                     ' SkipBadBlock=2,作为有效块处理：连续 有效块数*(最大坏块数+1)
-                    If mAppIni.SkipBadBlockMode = 2 Then
+                    If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                         ' Each site owns bit LoopIndex of the mask, so site 3 is &H8. Clearing
                         ' with &HFF - MdMask keeps only the low eight bits, so at most eight sites
                         ' are tracked.
@@ -289,7 +245,7 @@ Partial Class ClassFlash
                                         ' it to hold the data. Mode 1 always fails the site here,
                                         ' and mode 0 fails it only when blank plus bad blocks
                                         ' exceed mDBT_Count.
-                                        If mAppIni.SkipBadBlockMode = 1 Then        ' 使能跳过bad block
+                                        If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then        ' 使能跳过bad block
                                             ' 最后一块为 bad block
                                             Md = Md And (&HFF - MdMask)
                                             Report2.Md = Report2.Md And (&HFF - MdMask)
@@ -304,7 +260,7 @@ Partial Class ClassFlash
                                         End If
 
                                         ' EVP23
-                                        If mAppIni.SkipBadBlockMode = 0 Then
+                                        If mAppIni.SkipBadBlockMode = gBadBlockMode.Skip Then
                                             ' 不忽略坏块，检查总的坏块是否已够PBar数目
                                             If Pblank + ErrorBadBlock(LoopIndex) > mDBT_Count Then
                                                 ' 坏块合计数已超所有的缓冲坏块组全集
@@ -420,7 +376,7 @@ Partial Class ClassFlash
                                 ' EVP08
                                 ' 最后一块为 bad block
 
-                                If mAppIni.SkipBadBlockMode = 1 Then
+                                If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
                                     ReportError("校验失败", "校验器件失败(EVP08)")
                                     fs.Close()
                                     Return False
@@ -458,7 +414,7 @@ Partial Class ClassFlash
                                 StrPar = String.Join(",", Rerr_badblock) & "."
                             End If
 
-                            If mAppIni.SkipBadBlockMode = 2 Then
+                            If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                                 ReportAlarm("适配器#" & (LoopIndex + 1).ToString & ": 忽略芯片坏块数目共 " & Rerr_BadBlocks(LoopIndex).Count.ToString & "块: " & StrPar, False)
                             Else
                                 ReportAlarm("适配器#" & (LoopIndex + 1).ToString & ": 跳过芯片坏块数目共 " & Rerr_BadBlocks(LoopIndex).Count.ToString & "块: " & StrPar, False)
@@ -497,17 +453,12 @@ Partial Class ClassFlash
         ' 当前的位置
         Dim sp As Long = 0
 
-        Dim FileChecksum As Long
-        Dim Masked As Boolean
-        Dim FirstChecksunmSegStartPosition As Boolean
-        Dim FirstChecksumSegEndPosition As Boolean
 
         Dim WorkingChecksum As Long
         Dim ReadMode As Integer
-        Dim Md, Ms As Integer
 
-        Dim i, Z, J, K As Integer
-        Dim Prog0, LastProg As Integer
+        Dim i, J, K As Integer
+        Dim Prog0 As Integer
         Dim WholeCheckSum As Long
 
         Dim loopIndex As Integer
@@ -522,7 +473,6 @@ Partial Class ClassFlash
         Dim EndBlock As Integer
         Dim MaxLoopBlock As Integer
 
-        Dim PLBar As Integer
         Dim Res As ModuleDLL.gRes
 
         ' SPI592由于PCB差异，每次需要单片读
@@ -621,35 +571,35 @@ Partial Class ClassFlash
                 ' 额外部分，包含在块的最后一段
                 ' GD时的起始点
 
-                Dim Z1 As Boolean
-                Dim A1 As Boolean
-                Dim Y1 As Boolean
+                Dim allZero As Boolean
+                Dim allFF As Boolean
+                Dim mixed As Boolean
 
                 ' 2013 03.26检查区域
-                Z1 = False
-                A1 = False
-                Y1 = False
+                allZero = False
+                allFF = False
+                mixed = False
 
                 ' EVP41
                 ' 按字节法检测一个区域，包括00/ff
                 ' 不考虑异步的情况 2013.04.01
                 For K = 0 To SizeNandBlock - 1
-                    ' The scan leaves exactly one state. Z1 means every byte is 00, A1 means every
-                    ' byte is FF, and Y1 is set by the first other byte or a mix of both, which
-                    ' ends the scan.
+                    ' The scan leaves exactly one state. allZero means every byte is 00, allFF means
+                    ' every byte is FF, and mixed is set by the first other byte or a mix of both,
+                    ' which ends the scan.
                     If SourceBuf(K) = 0 Then
-                        Z1 = True
-                        If A1 Then Y1 = True
+                        allZero = True
+                        If allFF Then mixed = True
                     ElseIf SourceBuf(K) = 255 Then
-                        A1 = True
-                        If Z1 Then Y1 = True
+                        allFF = True
+                        If allZero Then mixed = True
                     Else
-                        Y1 = True
+                        mixed = True
                     End If
 
-                    If Y1 Then
-                        Z1 = False
-                        A1 = False
+                    If mixed Then
+                        allZero = False
+                        allFF = False
                         Exit For
 
                     End If
@@ -658,11 +608,11 @@ Partial Class ClassFlash
                 WorkingChecksum = 0
 
                 If CalcSum Then
-                    If Y1 Then
+                    If mixed Then
                         For K = 0 To SizeNandBlock - 1
                             WorkingChecksum += SourceBuf(K)
                         Next
-                    ElseIf Z1 Then
+                    ElseIf allZero Then
                         WorkingChecksum = 0
                     Else
                         ' The all-FF shortcut equals the byte sum, so 135168 * 255 = 34467840.
@@ -717,10 +667,6 @@ Partial Class ClassFlash
         End Try
 
     End Function
-
-#End Region
-
-#End Region
 
 #End Region
 
