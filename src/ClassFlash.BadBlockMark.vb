@@ -174,7 +174,7 @@ Partial Class ClassFlash
                 If (Report2.Md And dd) <> 0 AndAlso BadBlockTable(i * blockSum + bLast) > 0 Then
                     bd = bd Or dd
                     ' Adds to the existing counts and does not reset them.
-                    mBadBlcoks(i) += 1
+                    mBadBlocks(i) += 1
                 End If
             Next
         Next

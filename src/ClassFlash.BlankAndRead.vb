@@ -279,7 +279,7 @@ lblNext:
                         Else
                             strBadSkiped = String.Join(",", blocktemp) & "."
                         End If
-                        If mAppIni.SkipBadBlockMode = 2 Then
+                        If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                             strBadSkipedByPartition = Lang("忽略芯片坏块数目共 ", "Ignore chip bad block total ")
                         Else
                             strBadSkipedByPartition = Lang("跳过芯片坏块数目共 ", "Skip chip bad block total ")
@@ -361,14 +361,14 @@ lblSkipBad:
     ''' </summary>
     Private Function ReadNandSkipBadBlock() As Boolean
         Dim prog As Integer
-        If mAppIni.SkipBadBlockMode = 0 Then
+        If mAppIni.SkipBadBlockMode = gBadBlockMode.Skip Then
             ReportStart("正在读取", "正在读取器件(跳过坏块) #" & mAppIni.AdNoOnce.ToString & " ...")
-        ElseIf mAppIni.SkipBadBlockMode = 1 Then
+        ElseIf mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
             ReportStart("正在读取", "正在读取器件(按分区表跳过坏块) #" & mAppIni.AdNoOnce.ToString & " ...")
         End If
         Dim srcAddr(0) As Long, dstAddr(0) As Long, lenByte(0) As Long, lenByte2(0) As Long, blockWrited(0) As Long
         Dim addr As Long = 0, src As Long = 0
-        Dim blocaBad As New ArrayList
+        Dim blocksBad As New ArrayList
         Dim strbad(0) As String, strBadSkip As String
         Dim blk As Long, ii As Integer
         Dim opi As Integer
@@ -422,12 +422,12 @@ lblSkipBad:
                         addr = CLng(ii) * bpd
                         Exit For
                     Else
-                        If blocaBad.Count < 5 Then
+                        If blocksBad.Count < 5 Then
                             ReportAlarm(mAppIni.AdNoOnce - 1, "跳过坏块, 在块 " & ii & "(" & Hex(ii) & "h).", False)
-                        ElseIf blocaBad.Count = 5 Then
+                        ElseIf blocksBad.Count = 5 Then
                             ReportAlarm(mAppIni.AdNoOnce - 1, "跳过坏块 ...", False)
                         End If
-                        blocaBad.Add(ii.ToString)
+                        blocksBad.Add(ii.ToString)
                         blockBadCountCurrent = blockBadCountCurrent + 1
                         ' Going over the partition's bad-block limit marks the overall result as
                         ' failed, but reading continues.
@@ -473,16 +473,16 @@ lblSkipBad:
 lblDone:
         Next
         buffer0.Close()
-        If blocaBad.Count > 0 Then
-            strbad = blocaBad.ToArray(GetType(String))
+        If blocksBad.Count > 0 Then
+            strbad = blocksBad.ToArray(GetType(String))
             ' Block numbers are decimal. Only BadBlockMaxCound of them are listed, followed by
             ' "...".
-            If blocaBad.Count > mAppIni.BadBlockMaxCound Then
+            If blocksBad.Count > mAppIni.BadBlockMaxCound Then
                 strBadSkip = String.Join(",", strbad, 0, mAppIni.BadBlockMaxCound) & "..."
             Else
                 strBadSkip = String.Join(",", strbad) & "."
             End If
-            ReportAlarm("跳过坏块共 " & blocaBad.Count.ToString & " 个, 在块(Dec): " & strBadSkip, False)
+            ReportAlarm("跳过坏块共 " & blocksBad.Count.ToString & " 个, 在块(Dec): " & strBadSkip, False)
         End If
         ReportSuccess("读取成功", "读取器件成功")
         ReadNandSkipBadBlock = True

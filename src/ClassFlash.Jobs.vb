@@ -251,7 +251,7 @@ Partial Class ClassFlash
             ' An exception clears Md and reports the ms since t1 and since t0.
             Report2.Md = 0
             ReportAlarm(ex.ToString, False)
-            Report2.Info = Lang("检查器件接触错误(ETT0FF)!", "Check device touch error(ETT0FF)!") & gcAppName & " (V3.2.06.15) : " & (My.Computer.Clock.TickCount - t1).ToString & "/" & (My.Computer.Clock.TickCount - t0).ToString
+            Report2.Info = Lang("检查器件接触错误(ETT0FF)!", "Check device touch error(ETT0FF)!") & gcAppName & " (" & gcAppVersion & ") : " & (My.Computer.Clock.TickCount - t1).ToString & "/" & (My.Computer.Clock.TickCount - t0).ToString
             ReportError(Lang("检查错误", "Check Error"), Report2.Info)
             Return False
         End Try
@@ -322,7 +322,7 @@ Partial Class ClassFlash
         Catch ex As Exception
             Report2.Md = 0
             ReportAlarm(ex.ToString, False)
-            Report2.Info = Lang("检查器件接触错误(ETU0FF)！", "Check device touch error(ETU0FF)!") & gcAppName & " (V3.2.06.15) : " & (My.Computer.Clock.TickCount - t1).ToString & "/" & (My.Computer.Clock.TickCount - to1).ToString
+            Report2.Info = Lang("检查器件接触错误(ETU0FF)！", "Check device touch error(ETU0FF)!") & gcAppName & " (" & gcAppVersion & ") : " & (My.Computer.Clock.TickCount - t1).ToString & "/" & (My.Computer.Clock.TickCount - to1).ToString
             ReportError(Lang("检查错误", "Check Error"), Report2.Info)
             Return False
         End Try
@@ -392,7 +392,7 @@ Partial Class ClassFlash
         ' ReDim without Preserve gives a zeroed table on every run, so bad-block data does not
         ' carry over between chips.
         ReDim BadBlockTable((mDev.SizeNandBlockSum(0) * 8) - 1)
-        ReDim mBadBlcoks(7)
+        ReDim mBadBlocks(7)
         If aBo And mAppIni.CheckId Then
             aBo = CheckDevice(mAppIni.StopById)
             If aBo And Report2.Md > 0 Then
@@ -625,7 +625,7 @@ Label_Exit:
             bok = SpiNandUnlock(Report2.Md, mAppIni.IntEccEnable)
             ' SkipBadBlockMode 2 reads every block, and the verify below follows the same mode.
             ' Other values skip bad blocks.
-            If mAppIni.SkipBadBlockMode = 2 Then
+            If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                 bok = ReadNandAllBlocks(True)
             Else
                 bok = ReadNandSkipBadBlock()
@@ -646,7 +646,7 @@ Label_Exit:
             End If
             If bok And mAppIni.VerifyOnce Then
                 bok = SpiNandUnlock(Report2.Md, mAppIni.IntEccEnable)
-                If mAppIni.SkipBadBlockMode = 2 Then
+                If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                     bok = VerifyNandAllBlocks(mAppIni.StopBySwapBits)
                 Else
                     bok = VerifyNand(mAppIni.AccessUserBlocks, True)

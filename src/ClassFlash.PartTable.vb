@@ -173,13 +173,13 @@ Partial Friend Class ClassFlash
         ' Mode 0 scans the buffer only when the current operation is not a read. Mode 0 during a
         ' read, and mode 2, keep the single user-area entry set above. Any other mode parses the
         ' partition table file.
-        If mAppIni.SkipBadBlockMode = 0 And InStr(Report2.OperByUpMain, "Read") <= 0 Then
+        If mAppIni.SkipBadBlockMode = gBadBlockMode.Skip And InStr(Report2.OperByUpMain, "Read") <= 0 Then
             rstr = Lang("扫描缓冲区", "Scan Buffer")
             ReportStart(rstr, "已选择[坏块管理模式=Skip Bad Block (跳过坏块)], 扫描缓冲区数据...")
             If Not GetUbaInfoByScanBuffer(mDBT_FF, mPart) Then
                 Return False
             End If
-        ElseIf mAppIni.SkipBadBlockMode = 2 Or mAppIni.SkipBadBlockMode = 0 Then
+        ElseIf mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Or mAppIni.SkipBadBlockMode = gBadBlockMode.Skip Then
             Return True
         Else
             rstr = Lang("解析分区表", "Load Part")
@@ -199,10 +199,10 @@ Partial Friend Class ClassFlash
         Dim partStartList, partEndList, partPercentList, partAvailList, partSpareList, DBT_FF3 As ArrayList
         Dim i, j, n, m As Integer
         Try
-            Dim spj As Integer = mDev.SizeNand.Length
+            Dim partBufferNo As Integer = mDev.SizeNand.Length
             ' The partition table lives in the buffer file numbered one past the last data area;
             ' with two areas (Buffer0, Buffer1) it is Buffer2.buf.
-            tmpFilePath = mOpt.BufferPath & "\Buffer" & spj.ToString & ".buf"
+            tmpFilePath = mOpt.BufferPath & "\Buffer" & partBufferNo.ToString & ".buf"
             If File.Exists(tmpFilePath) = False Then
                 reStr = Lang("文件不存在(EPT01)! 请打开有效的分区表文件... ", "The file does not exist(EPT01). Please open a valid Partition Table file. ")
                 Return False

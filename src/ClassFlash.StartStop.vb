@@ -527,16 +527,16 @@ Partial Friend Class ClassFlash
     End Function
 
     Private Sub ReportMainSaveLogCid(ByVal cidVal() As String)
-        Dim sss As String = ""
+        Dim cidList As String = ""
         Dim i As Integer
         For i = 0 To cidVal.Length - 1
-            sss = sss & cidVal(i) & "|"
+            cidList = cidList & cidVal(i) & "|"
         Next i
         ' Fields are joined with "|" and the trailing separator is removed. An empty array gives
         ' "".
-        If Right(sss, 1) = "|" Then sss = Left(sss, sss.Length - 1)
+        If Right(cidList, 1) = "|" Then cidList = Left(cidList, cidList.Length - 1)
         Report2.Oper = "SaveLogCid"
-        Report2.Info = sss
+        Report2.Info = cidList
         Report()
     End Sub
 

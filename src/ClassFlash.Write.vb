@@ -19,7 +19,6 @@ Partial Friend Class ClassFlash
         Dim PagePerBlock As Integer = SizeNandBlock \ SizeNandPage
         Dim tmpBuf64(SizeNandBlock - 1) As Byte
         Dim tmpBuf(SizeNandPage - 1) As Byte
-        Dim CEM As Integer
         Dim Lcr As Integer
         Dim AdrsBuffer(mDev.Md - 1) As Long, AdrsFlash(mDev.Md - 1) As Long
         Dim AdrsBuffer32(mDev.Md - 1) As Long
@@ -37,7 +36,6 @@ Partial Friend Class ClassFlash
             SwBit = 0
         End If
 
-        CEM = SizeNandBlock '每块长度
         Dim strVR As String = ""
         If verifyByBlock = True Then
             strVR += ", 内含逐块校验"
@@ -90,7 +88,6 @@ Partial Friend Class ClassFlash
                     AdrsBuffer32(i) = 0
                     AdrsBuffer(i) = DaIn
                     AdrsFlash(i) = CLng(DaIn) * SizeNandBlock
-                    AdrsFlash(i) = CLng(DaIn) * SizeNandBlock
                 Next
                 Dim goNext As Boolean = True
                 Do
@@ -104,7 +101,7 @@ Partial Friend Class ClassFlash
                         Id = Report2.Md
                     End If
                     Select Case mAppIni.SkipBadBlockMode
-                        Case 2 ' 忽略坏块
+                        Case gBadBlockMode.Hardcopy ' 忽略坏块
                             For i = 0 To mDev.Md - 1 '* For
                                 GK = Pow(2, i)
                                 If (Id And GK) = 0 Then
@@ -112,7 +109,6 @@ Partial Friend Class ClassFlash
                                 End If
                                 CeAddr = CInt(AdrsBuffer(i))
                                 AdrsFlash(i) = CLng(CeAddr) * SizeNandBlock
-                                AdrsFlash(i) = CLng(CeAddr) * CEM
                                 If BadBlockTable(i * SizeNandBlockSum + CeAddr) > 0 Then
                                     Id = Id And (255 - GK)
                                     AdrsBuffer32(i) += 1
@@ -151,7 +147,6 @@ Partial Friend Class ClassFlash
                                     If BadBlockTable(i * SizeNandBlockSum + CeAddr) = 0 Then
                                         AdrsBuffer(i) = CeAddr
                                         AdrsFlash(i) = CLng(CeAddr) * SizeNandBlock
-                                        AdrsFlash(i) = CLng(CeAddr) * CEM
                                         Exit For
                                     End If
                                     AdrsBuffer32(i) += 1
@@ -179,7 +174,7 @@ Partial Friend Class ClassFlash
                                     End If
                                     If CeAddr = StarIn Then
                                         '最后块是坏块
-                                        If mAppIni.SkipBadBlockMode = 1 Then
+                                        If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
                                             Id = Id And (255 - GK)
                                             Report2.Md = Report2.Md And (255 - GK)
                                             ReportError(i, "编程错误", "适配器#" & (i + 1).ToString & ": 编程错误(EWP05), 在块 " & CeAddr.ToString & "(" & Hex(CeAddr) & "h), 芯片所在分区" & (ps + 1).ToString & " 末块(" & Hex(CeAddr) & "h)为坏块, 已没空闲块写入数据块(" & Hex(RealBlock) & "h)!")
@@ -189,7 +184,7 @@ Partial Friend Class ClassFlash
                                                 Return False
                                             End If
                                             GoTo GoWrite
-                                        ElseIf mAppIni.SkipBadBlockMode = 0 Then
+                                        ElseIf mAppIni.SkipBadBlockMode = gBadBlockMode.Skip Then
                                             If ALID + AdrsBuffer32(i) > mDBT_Count Then
                                                 Id = Id And (255 - GK)
                                                 Report2.Md = Report2.Md And (255 - GK)
@@ -249,7 +244,7 @@ GoWrite:
                                 Continue For
                             End If
                             '超过芯片最大坏块限制！
-                            If mAppIni.SkipBadBlockMode = 1 Then
+                            If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
                                 ReportError("编程失败", "编程器件失败(EWP013)")
                                 fsBuf.Close()
                                 Return False
@@ -264,7 +259,7 @@ GoWrite:
                     goNext = True
                     If Id > 0 Then
                         '*******************************写文件, 适配器***********************************
-                        RES = NandDriver.WriteNand(fsBuf, CLng(RealBlock) * CEM, AdrsFlash, CEM, SizeNandPage, Id, Report2.Rmd)
+                        RES = NandDriver.WriteNand(fsBuf, CLng(RealBlock) * SizeNandBlock, AdrsFlash, SizeNandBlock, SizeNandPage, Id, Report2.Rmd)
                         If isCancel(RES, "ECM022") Then
                             fsBuf.Close()
                             Return False
@@ -309,7 +304,7 @@ GoWrite:
                                     Continue For
                                 End If
                                 '超过芯片最大坏块限制！
-                                If mAppIni.SkipBadBlockMode = 1 Then
+                                If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
                                     ReportError("编程失败", "编程器件失败(EWP08)")
                                     fsBuf.Close()
                                     Return False
@@ -322,8 +317,8 @@ GoWrite:
                             Continue Do
                         Else
                             '*******************************校验文件, 逐块***********************************
-                            StarAdrs = CLng(RealBlock) * CEM
-                            RES = NandDriver.VerifyNand(fsBuf, StarAdrs, AdrsFlash, CEM, SizeNandPage, Id, VerifyMd, SwBit, SwByte)
+                            StarAdrs = CLng(RealBlock) * SizeNandBlock
+                            RES = NandDriver.VerifyNand(fsBuf, StarAdrs, AdrsFlash, SizeNandBlock, SizeNandPage, Id, VerifyMd, SwBit, SwByte)
                             If isCancel(RES, "ECM023") Then
                                 fsBuf.Close()
                                 Return False
@@ -365,7 +360,7 @@ GoWrite:
                                 Continue For
                             End If
                             '超过芯片最大坏块限制！
-                            If mAppIni.SkipBadBlockMode = 1 Then
+                            If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
                                 ReportError("编程失败", "编程器件失败(EWP10)")
                                 fsBuf.Close()
                                 Return False
@@ -380,7 +375,7 @@ GoWrite:
             Next
             fsBuf.Close()
 
-            Dim Veams(0) As String
+            Dim blockTexts(0) As String
             For I = 0 To mDev.Md - 1
                 If (Report2.Md And (2 ^ I)) = 0 Then
                     Continue For
@@ -389,19 +384,19 @@ GoWrite:
                     Continue For
                 End If
                 If arrBadBlock(I).Count > 0 Then
-                    ReDim Veams(arrBadBlock(I).Count - 1)
+                    ReDim blockTexts(arrBadBlock(I).Count - 1)
                     For j = 0 To arrBadBlock(I).Count - 1
-                        Veams(j) = arrBadBlock(I).Item(j).ToString & "h"
+                        blockTexts(j) = arrBadBlock(I).Item(j).ToString & "h"
                     Next
                     If arrBadBlock(I).Count > 10 Then
-                        strBadBlockMsg = String.Join(",", Veams, 0, 8) & "..." & arrBadBlock(I).Item(arrBadBlock(I).Count - 1).ToString & "h."
+                        strBadBlockMsg = String.Join(",", blockTexts, 0, 8) & "..." & arrBadBlock(I).Item(arrBadBlock(I).Count - 1).ToString & "h."
                     Else
-                        strBadBlockMsg = String.Join(",", Veams) & "."
+                        strBadBlockMsg = String.Join(",", blockTexts) & "."
                     End If
                 Else
                     Continue For
                 End If
-                If mAppIni.SkipBadBlockMode = 2 Then
+                If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                     ReportAlarm("适配器#" & (I + 1).ToString & ": 忽略芯片坏块数目共 " & arrBadBlock(I).Count.ToString & "块: " & strBadBlockMsg, False)
                 Else
                     ReportAlarm("适配器#" & (I + 1).ToString & ": 跳过芯片坏块数目共 " & arrBadBlock(I).Count.ToString & "块: " & strBadBlockMsg, False)
@@ -417,14 +412,14 @@ GoWrite:
                     Continue For
                 End If
                 If arrNewBadBlock(I).Count > 0 Then
-                    ReDim Veams(arrNewBadBlock(I).Count - 1)
+                    ReDim blockTexts(arrNewBadBlock(I).Count - 1)
                     For j = 0 To arrNewBadBlock(I).Count - 1
-                        Veams(j) = arrNewBadBlock(I).Item(j).ToString & "h"
+                        blockTexts(j) = arrNewBadBlock(I).Item(j).ToString & "h"
                     Next
                     If arrNewBadBlock(I).Count > 10 Then
-                        strBadBlockMsg = String.Join(",", Veams, 0, 8) & "..." & arrNewBadBlock(I).Item(arrNewBadBlock(I).Count - 1).ToString & "h."
+                        strBadBlockMsg = String.Join(",", blockTexts, 0, 8) & "..." & arrNewBadBlock(I).Item(arrNewBadBlock(I).Count - 1).ToString & "h."
                     Else
-                        strBadBlockMsg = String.Join(",", Veams) & "."
+                        strBadBlockMsg = String.Join(",", blockTexts) & "."
                     End If
                 Else
                     Continue For
@@ -433,14 +428,14 @@ GoWrite:
             Next
 
             If Not AL_NoneData Is Nothing AndAlso AL_NoneData.Count > 0 Then
-                ReDim Veams(AL_NoneData.Count - 1)
+                ReDim blockTexts(AL_NoneData.Count - 1)
                 For j = 0 To AL_NoneData.Count - 1
-                    Veams(j) = AL_NoneData.Item(j).ToString & "h"
+                    blockTexts(j) = AL_NoneData.Item(j).ToString & "h"
                 Next
                 If AL_NoneData.Count > 10 Then
-                    strBadBlockMsg = String.Join(",", Veams, 0, 8) & "..." & AL_NoneData.Item(AL_NoneData.Count - 1).ToString & "h."
+                    strBadBlockMsg = String.Join(",", blockTexts, 0, 8) & "..." & AL_NoneData.Item(AL_NoneData.Count - 1).ToString & "h."
                 Else
-                    strBadBlockMsg = String.Join(",", Veams) & "."
+                    strBadBlockMsg = String.Join(",", blockTexts) & "."
                 End If
 
                 ReportAlarm("忽略空白块数目共 " & AL_NoneData.Count.ToString & "块: " & strBadBlockMsg, False)

@@ -11,7 +11,7 @@ Partial Friend Class ClassFlash
     Private mIdv(7) As String
     Private mPsn(7) As String
     Private BadBlockTable() As Byte
-    Private mBadBlcoks(7) As Integer
+    Private mBadBlocks(7) As Integer
     Private mParData00FF01(7, 0) As Integer
     Private mCid(7) As String
     Private mCidOld(7) As String
@@ -81,7 +81,6 @@ Partial Friend Class ClassFlash
             mLanguage = Me.mOpt.Language
             Report2.AppId = Me.mOpt.AppId         'ID从0开始，Mac地址，上位机位置，通道
             NandDriver.Opt = Value
-            Report2.AppId = Me.mOpt.AppId         'ID从0开始，Mac地址，上位机位置，通道
             ' MdNc is indexed by AppId, so AppId has to be a valid index into that array.
             Report2.MdNc = Me.mOpt.MdNc(Report2.AppId)
             ReDim Report2.Res(15)

@@ -62,50 +62,50 @@ Partial Class FormApp
         Dim Oper As String
 
         Dim Progress(cMdMax) As Integer
-        Dim Progress1() As String
+        Dim progressTexts() As String
         Dim sProgress As String
-        Dim Ts As String
+        Dim logText As String
 
         Dim ProColor As UP2013Module.ModuleDLL.gColor
-        Dim Long1 As Integer
-        Dim toshiba As String
-        Dim toshiba1 As String
+        Dim prog As Integer
+        Dim progText As String
+        Dim touchText As String
 
         Dim time As Single
 
         ' The report is one string of fields joined by "//": 0 app id, 1 operation, 2 "++" list of
-        ' per-unit progress, 3 "++" list of texts, 4 log line, 5 Ts, 6 color code, 7 percent, 8
-        ' status text, 9 time, 10 touch data. A report with fewer than eleven fields fails here on
+        ' per-unit progress, 3 "++" list of texts, 4 info line, 5 log line, 6 color code, 7 percent,
+        ' 8 status text, 9 time, 10 touch data. A report with fewer than eleven fields fails here on
         ' the UI thread.
         Str = Split(rep, "//")
         AppId = CInt(Str(0))
         Oper = Str(1)
-        Dim s20 As String = Str(2)
-        Dim ss20() As String = Split(s20, "++")
+        Dim progressField As String = Str(2)
+        Dim progressValues() As String = Split(progressField, "++")
         ' Pads or cuts the list to cMdMax + 1 entries so the loop below stays in range. Padded
         ' entries convert to 0, but an empty field inside the list, as in "5++++7", fails CInt.
-        ReDim Preserve ss20(cMdMax)
+        ReDim Preserve progressValues(cMdMax)
         For I As Int32 = 0 To cMdMax
-            Progress(I) = CInt(ss20(I))
+            Progress(I) = CInt(progressValues(I))
         Next
 
-        Progress1 = Split(Str(3), "++")
+        progressTexts = Split(Str(3), "++")
         sProgress = Str(4)
-        Ts = Str(5)
+        logText = Str(5)
         If Str(6) <> "" Then ProColor = CInt(Str(6))
         ' Only a non-empty percent is clamped to 1..100, so "150" shows 100 and "0" shows 1. An
-        ' empty field leaves Long1 at 0, which ProgressBarAll.Value accepts.
+        ' empty field leaves prog at 0, which ProgressBarAll.Value accepts.
         If Str(7) <> "" Then
-            Long1 = CInt(Str(7))
-            If Long1 < 1 Then Long1 = 1
-            If Long1 > 100 Then Long1 = 100
+            prog = CInt(Str(7))
+            If prog < 1 Then prog = 1
+            If prog > 100 Then prog = 100
         End If
-        toshiba = Str(8)
+        progText = Str(8)
         If Str(9) <> "" Then time = CSng(Str(9))
-        toshiba1 = Str(10)
+        touchText = Str(10)
 
         If Oper = "CheckTouch" Or Oper = "ShowTouch" Then
-            Call DisplayTouch(AppId, Oper, toshiba1)
+            Call DisplayTouch(AppId, Oper, touchText)
         End If
 
 
@@ -138,20 +138,20 @@ Partial Class FormApp
             sPerc = "%"
             ProgressBarAll.Style = ProgressBarStyle.Continuous
         End If
-        ProgressBarAll.Value = Long1
+        ProgressBarAll.Value = prog
         ' 0 and 100 print without decimals. Other values use "#0.0", so 37 shows as "37.0%".
-        If Long1 = 100 Or Long1 = 0 Then
-            LabelProg.Text = CStr(Long1) & sPerc
+        If prog = 100 Or prog = 0 Then
+            LabelProg.Text = CStr(prog) & sPerc
         Else
-            LabelProg.Text = Format(Long1, "#0.0") & sPerc
+            LabelProg.Text = Format(prog, "#0.0") & sPerc
         End If
 
-        If toshiba <> "" Then
-            LabelProgressText.Text = toshiba
+        If progText <> "" Then
+            LabelProgressText.Text = progText
         End If
-        ' This runs after the toshiba text, so when both are set the first "++" text wins.
-        If Progress1(0) <> "" Then
-            LabelProgressText.Text = Progress1(0)
+        ' This runs after the status text, so when both are set the first "++" text wins.
+        If progressTexts(0) <> "" Then
+            LabelProgressText.Text = progressTexts(0)
         End If
 
     End Sub
@@ -248,23 +248,23 @@ Partial Class FormApp
     ''' </summary>
     Private Sub DisplayDevice()
 
-        Dim toshiba As String
-        toshiba = ""
-        toshiba = toshiba & "类型:" & mDev.types & vbCrLf
-        toshiba = toshiba & "厂商:" & mDev.Manu & vbCrLf
+        Dim deviceText As String
+        deviceText = ""
+        deviceText = deviceText & "类型:" & mDev.types & vbCrLf
+        deviceText = deviceText & "厂商:" & mDev.Manu & vbCrLf
         ' Only the text before the first space of Device is shown.
-        toshiba = toshiba & "型号:" & Split(mDev.Device, " ")(0) & vbCrLf
-        toshiba = toshiba & "封装:" & mDev.Package & vbCrLf
-        toshiba = toshiba & "座头:" & mDev.Adapter & vbCrLf
+        deviceText = deviceText & "型号:" & Split(mDev.Device, " ")(0) & vbCrLf
+        deviceText = deviceText & "封装:" & mDev.Package & vbCrLf
+        deviceText = deviceText & "座头:" & mDev.Adapter & vbCrLf
         ' Integer division gives whole MB, so 3221225472 bytes shows 3072MB and anything under 1
         ' MB shows 0.
-        toshiba = toshiba & "容量:" & CStr(mDev.SizeAll \ 1024 \ 1024) & "MB" & vbCrLf
+        deviceText = deviceText & "容量:" & CStr(mDev.SizeAll \ 1024 \ 1024) & "MB" & vbCrLf
 
-        toshiba = toshiba & vbCrLf
+        deviceText = deviceText & vbCrLf
         ' For a missing file GetLastWriteTime returns a placeholder time instead of throwing.
-        toshiba = toshiba & "G0:" & File.GetLastWriteTime(UP2013Module.ModuleDLL.gcBasePath & "\DAT\G0.DAT") & vbCrLf
-        toshiba = toshiba & "L0:" & File.GetLastWriteTime(UP2013Module.ModuleDLL.gcBasePath & "\DAT\L0.DAT") & vbCrLf
-        txtDevice.Text = toshiba
+        deviceText = deviceText & "G0:" & File.GetLastWriteTime(UP2013Module.ModuleDLL.gcBasePath & "\DAT\G0.DAT") & vbCrLf
+        deviceText = deviceText & "L0:" & File.GetLastWriteTime(UP2013Module.ModuleDLL.gcBasePath & "\DAT\L0.DAT") & vbCrLf
+        txtDevice.Text = deviceText
 
         CheckBoxTouch.Checked = mOpt.CheckTouch
         CheckBoxShort.Checked = mOpt.CheckShort
@@ -765,13 +765,13 @@ Partial Class FormApp
         Next
         If SaveChanged = True Then
             Call Pro("缓冲区已被编辑", Color.Red)
-            Dim toshiba As String
+            Dim bufferPath As String
             If mOpt.BufferPath <> "" Then
-                toshiba = mOpt.BufferPath
+                bufferPath = mOpt.BufferPath
             Else
-                toshiba = UP2013Module.ModuleDLL.gcBasePath & "\BUF"
+                bufferPath = UP2013Module.ModuleDLL.gcBasePath & "\BUF"
             End If
-            Dim TempFile As String = toshiba & "\Buffer.par"
+            Dim TempFile As String = bufferPath & "\Buffer.par"
             If File.Exists(TempFile) = True Then
                 File.Delete(TempFile)
             End If

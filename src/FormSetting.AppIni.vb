@@ -20,7 +20,7 @@ Partial Public Class FormSetting
     Private Sub DisplayAppIni()
         If InStr(mShowType, "MassProgram") > 0 Or InStr(mShowType, "AutoProgram") > 0 Or InStr(mShowType, "Setting") > 0 Then
             '*********************************************************************************************************************
-            LabelMass.Text = "该页用于烧录和量产, 请根据操作要求选择相应的操作流程与选项参数。(V3.2.06.15)"
+            LabelMass.Text = "该页用于烧录和量产, 请根据操作要求选择相应的操作流程与选项参数。(" & gcAppVersion & ")"
             CheckBoxCheckBadBlock.Text = "检测坏块(新料须勾选)"
             ' The upper bounds 16 and 4 must stay within the items of ComboBoxProNo and
             ' ComboBoxAdNo.

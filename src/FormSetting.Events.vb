@@ -11,7 +11,7 @@ Partial Public Class FormSetting
     '全局变量
 
     Sub ReportSetting()
-        Dim s As String = gcAppName & " (V3.2.06.15) 烧录设置与选项如下：" & vbCrLf
+        Dim s As String = gcAppName & " (" & gcAppVersion & ") 烧录设置与选项如下：" & vbCrLf
         s = s & GroupBoxFlow.Text & "：" & vbCrLf
         s = s & "    " & LabelProNo.Text & " = " & ComboBoxProNo.Text & vbCrLf
         ' An AdNo of 0 is reported as all units, not as a unit number.
@@ -98,7 +98,7 @@ Partial Public Class FormSetting
         s = s & vbCrLf
 
 
-        s = s & gcAppName & " (V3.2.06.15) " & TabPageAuto.Text & "等参数如上。" & vbCrLf
+        s = s & gcAppName & " (" & gcAppVersion & ") " & TabPageAuto.Text & "等参数如上。" & vbCrLf
         ' Drops the final vbCrLf (two characters) so the summary does not end with an empty line.
         ' This relies on every branch above ending in vbCrLf.
         s = Strings.Left(s, s.Length - 2)
@@ -126,7 +126,7 @@ Partial Public Class FormSetting
     Private Function GetAppAbout() As String
 
         Dim s As String
-        s = gcAppName & " (V3.2.06.15): " & vbCrLf
+        s = gcAppName & " (" & gcAppVersion & "): " & vbCrLf
         s = s & "  20220520+ 支持可选功能项值：【读取器件UID】与【器件UID重复终止量产】。" & vbCrLf
 
         s = s & "  20210805: 支持更多厂商读取芯片ID与Status Register，优化芯片标志新坏块，写入指定标记值。" & vbCrLf
@@ -268,7 +268,7 @@ Partial Public Class FormSetting
                 ' Index 2 turns program-verify off, and in Read mode it also turns the bad-block
                 ' check off. Every other index turns them back on. Because mBusy is set, those
                 ' checkboxes' own confirmation prompts do not appear.
-                If ComboBoxSkipBadBlockMode.SelectedIndex = 2 Then
+                If ComboBoxSkipBadBlockMode.SelectedIndex = gBadBlockMode.Hardcopy Then
                     CheckBoxCheckBadBlock.Checked = False
                     CheckBoxProgramVerify.Checked = False
                 Else
@@ -277,7 +277,7 @@ Partial Public Class FormSetting
                 End If
                 CheckBoxCheckBadBlockByOne.Enabled = CheckBoxCheckBadBlock.Checked
             Else
-                If ComboBoxSkipBadBlockMode.SelectedIndex = 2 Then
+                If ComboBoxSkipBadBlockMode.SelectedIndex = gBadBlockMode.Hardcopy Then
                     CheckBoxProgramVerify.Checked = False
                 Else
                     CheckBoxProgramVerify.Checked = True

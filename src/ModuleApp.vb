@@ -600,7 +600,7 @@ Module ModuleApp
         Return True
     End Function
 
-    Friend Function GetInitSwbit(ByVal dev As UP2013Module.ModuleDLL.gDeviceStructure, ByRef swBit As Integer, ByRef swByte As Integer, ByRef badBlcokMax As Integer) As Boolean
+    Friend Function GetInitSwbit(ByVal dev As UP2013Module.ModuleDLL.gDeviceStructure, ByRef swBit As Integer, ByRef swByte As Integer, ByRef badBlockMax As Integer) As Boolean
         Dim s() As String, tmp() As String
         Dim pageMain As Integer
         Dim pageSpare As Integer
@@ -622,7 +622,7 @@ Module ModuleApp
 
         ' Double division rounded to Integer with banker's rounding, e.g. 1024 blocks: 20.48 gives
         ' 20; 1075 blocks: 21.5 gives 22.
-        badBlcokMax = blocks / 50
+        badBlockMax = blocks / 50
         'ByRef:
         If dev.BlockFormat <> "X" Then          'SPINAND.INI
             tmp = Split(dev.BlockFormat, "/")
@@ -631,7 +631,7 @@ Module ModuleApp
                 swBit = tmp(0)
                 s = Split(tmp(1), "+")
                 swByte = s(0)
-                If s.Length >= 2 Then badBlcokMax = s(1)
+                If s.Length >= 2 Then badBlockMax = s(1)
                 r = True
             End If
         End If

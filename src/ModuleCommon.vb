@@ -31,8 +31,8 @@ Module ModuleCommon
     ''' <summary>
     ''' The call fills the three ByRef values; a nonzero result means success.
     ''' </summary>
-    Public Function GetDiskFreeSpace(ByVal RootPathName As String, ByRef BytesFreeToCalller As Long, ByRef TotalBytes As Long, ByRef TotalFreeBytes As Long) As Long
-        Return SafeNativeMethods.GetDiskFreeSpaceEx(RootPathName, BytesFreeToCalller, TotalBytes, TotalFreeBytes)
+    Public Function GetDiskFreeSpace(ByVal RootPathName As String, ByRef BytesFreeToCaller As Long, ByRef TotalBytes As Long, ByRef TotalFreeBytes As Long) As Long
+        Return SafeNativeMethods.GetDiskFreeSpaceEx(RootPathName, BytesFreeToCaller, TotalBytes, TotalFreeBytes)
     End Function
 
     Public Function IsVbSdk() As Boolean
