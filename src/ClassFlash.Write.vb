@@ -19,7 +19,7 @@ Partial Friend Class ClassFlash
         Dim PagePerBlock As Integer = SizeNandBlock \ SizeNandPage
         Dim tmpBuf64(SizeNandBlock - 1) As Byte
         Dim tmpBuf(SizeNandPage - 1) As Byte
-        Dim Lcr As Integer
+        Dim doneBlocks As Integer
         Dim AdrsBuffer(mDev.Md - 1) As Long, AdrsFlash(mDev.Md - 1) As Long
         Dim AdrsBuffer32(mDev.Md - 1) As Long
         Dim i As Integer
@@ -43,10 +43,10 @@ Partial Friend Class ClassFlash
         Dim strCD As String = String.Concat("正在编程器件", CalcAdNo(Report2.Md, False), strVR, ",", SwBit.ToString, "/", SwByte.ToString, " ...")
         ReportStart(Lang("正在编程", "Programing"), strCD)
 
-        Dim Gm As Integer  '旧百分比
-        Lcr = 0
-        Dim Md As Integer
-        Dim DaIn As Integer, StarIn As Integer
+        Dim oldProg As Integer  '旧百分比
+        doneBlocks = 0
+        Dim prog As Integer
+        Dim partStart As Integer, partEnd As Integer
         Const TimeAddDef As Integer = 3000
         Dim TimeAdd As Integer = mOpt.PulseNand * mDev.SizeNandBlock(0) \ 20000 + TimeAddDef
         Dim RES As UP2013Module.ModuleDLL.gRes = NandDriver.SetTimeout(mOpt.PulseNand, mOpt.TimeOutNand, TimeAdd)
@@ -68,33 +68,33 @@ Partial Friend Class ClassFlash
                 arrNewBadBlock(i) = New System.Collections.ArrayList
             Next
             For ps As Integer = 0 To mPart.Length \ 6 - 1
-                DaIn = mPart(0 + 6 * ps)
-                StarIn = mPart(1 + 6 * ps)
-                Dim ALID As Integer = mPart(2 + 6 * ps)
-                Dim AL As Integer = mPart(3 + 6 * ps)
+                partStart = mPart(0 + 6 * ps)
+                partEnd = mPart(1 + 6 * ps)
+                Dim processBlocks As Integer = mPart(2 + 6 * ps)
+                Dim availBlocks As Integer = mPart(3 + 6 * ps)
                 Dim BBlockSum As Integer = mPart(4 + 6 * ps)
                 RealBlock = mPart(5 + 6 * ps)
                 If mAppIni.BadBlockMaxByPart = True Then
                     BBlockSum = mAppIni.BadBlockMaxCoundByPart(ps)
                 End If
 
-                If ALID = 0 Then
-                    ReportAlarm("Skip blank partition #" & AddPre00((ps + 1).ToString) & ", block " & DaIn.ToString & " - " & StarIn.ToString & ", none data block.", False)
+                If processBlocks = 0 Then
+                    ReportAlarm("Skip blank partition #" & AddPre00((ps + 1).ToString) & ", block " & partStart.ToString & " - " & partEnd.ToString & ", none data block.", False)
                     Continue For
                 End If
 
-                Lcr = 0
+                doneBlocks = 0
                 For i = 0 To mDev.Md - 1
                     AdrsBuffer32(i) = 0
-                    AdrsBuffer(i) = DaIn
-                    AdrsFlash(i) = CLng(DaIn) * SizeNandBlock
+                    AdrsBuffer(i) = partStart
+                    AdrsFlash(i) = CLng(partStart) * SizeNandBlock
                 Next
                 Dim goNext As Boolean = True
                 Do
-                    Md = 100 * RealBlock / SizeNandBlockSum
-                    If Gm <> Md Then
-                        Gm = Md
-                        Report2.Prog = Md
+                    prog = 100 * RealBlock / SizeNandBlockSum
+                    If oldProg <> prog Then
+                        oldProg = prog
+                        Report2.Prog = prog
                         Report()
                     End If
                     If goNext = True Then
@@ -143,7 +143,7 @@ Partial Friend Class ClassFlash
                                     Continue For
                                 End If
                                 Dim CeAddr0 As Integer = AdrsBuffer(i)
-                                For CeAddr = CeAddr0 To StarIn
+                                For CeAddr = CeAddr0 To partEnd
                                     If BadBlockTable(i * SizeNandBlockSum + CeAddr) = 0 Then
                                         AdrsBuffer(i) = CeAddr
                                         AdrsFlash(i) = CLng(CeAddr) * SizeNandBlock
@@ -172,7 +172,7 @@ Partial Friend Class ClassFlash
                                         End If
                                         GoTo GoWrite
                                     End If
-                                    If CeAddr = StarIn Then
+                                    If CeAddr = partEnd Then
                                         '最后块是坏块
                                         If mAppIni.SkipBadBlockMode = gBadBlockMode.Partition Then
                                             Id = Id And (255 - GK)
@@ -185,7 +185,7 @@ Partial Friend Class ClassFlash
                                             End If
                                             GoTo GoWrite
                                         ElseIf mAppIni.SkipBadBlockMode = gBadBlockMode.Skip Then
-                                            If ALID + AdrsBuffer32(i) > mDBT_Count Then
+                                            If processBlocks + AdrsBuffer32(i) > mDBT_Count Then
                                                 Id = Id And (255 - GK)
                                                 Report2.Md = Report2.Md And (255 - GK)
                                                 ReportError(i, "", "适配器#" & (i + 1).ToString & ": 编程错误(EWP23), 在块 " & CeAddr.ToString & "(" & Hex(CeAddr) & "h), 末块(" & Hex(CeAddr) & "h)为坏块，并且坏块数目共 " & arrBadBlock(i).Count.ToString & "块, 已没空闲块写入有效数据块(共 " & mDBT_Count.ToString & "块)!")
@@ -210,7 +210,7 @@ Partial Friend Class ClassFlash
                                         GoTo GoWrite
                                     End If
                                 Next
-                                If CeAddr > StarIn Then
+                                If CeAddr > partEnd Then
                                     Id = Id And (255 - GK)
                                     If Id = 0 And goNext = True Then
                                         'All bad blocks.
@@ -223,8 +223,8 @@ GoWrite:
                     If mAppIni.WriteBlankBlock = False AndAlso mParData00FF01(ce, RealBlock) = 255 Then
                         '空白块不写
                         AL_NoneData.Add(Hex(RealBlock))
-                        Lcr += 1
-                        If Lcr = ALID Then
+                        doneBlocks += 1
+                        If doneBlocks = processBlocks Then
                             Exit Do
                         End If
                         RealBlock += 1
@@ -290,8 +290,8 @@ GoWrite:
                             End If
                         Next
                         If verifyByBlock = False Then
-                            Lcr += 1
-                            If Lcr = ALID Then
+                            doneBlocks += 1
+                            If doneBlocks = processBlocks Then
                                 Exit Do
                             End If
                             RealBlock += 1
@@ -346,8 +346,8 @@ GoWrite:
                     End If
                     '***********************************************************************************
                     If goNext = True Then
-                        Lcr += 1
-                        If Lcr = ALID Then
+                        doneBlocks += 1
+                        If doneBlocks = processBlocks Then
                             Exit Do
                         End If
                         RealBlock += 1

@@ -180,10 +180,6 @@ Partial Public Class FormSetting
 
     End Sub
 
-    Private Sub ComboBoxCheckAdNo_KeyPress(sender As Object, e As KeyPressEventArgs) Handles ComboBoxAdNo.KeyPress
-        e.KeyChar = Nothing
-
-    End Sub
 
     Private Sub ComboBoxAdNo_KeyPress(sender As Object, e As KeyPressEventArgs) Handles ComboBoxAdNo.KeyPress
         e.KeyChar = Nothing

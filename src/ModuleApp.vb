@@ -496,7 +496,7 @@ Module ModuleApp
 
             If init Then
                 ' "PART" is tested before "HARD", so a device name containing both gets Partition.
-                If a.DataFileType = 3 Or a.DataFileType = 1 Or InStr(UCase(dev.Device), "PART") > 0 Then
+                If a.DataFileType = gDataFileType.SmtImage Or a.DataFileType = gDataFileType.Partition Or InStr(UCase(dev.Device), "PART") > 0 Then
                     a.SkipBadBlockMode = gBadBlockMode.Partition
                 ElseIf InStr(UCase(dev.Device), "HARD") > 0 Then
                     a.SkipBadBlockMode = gBadBlockMode.Hardcopy
@@ -504,7 +504,7 @@ Module ModuleApp
                     a.SkipBadBlockMode = gBadBlockMode.Skip
                 End If
                 ' In a single-line If, both assignments after Then depend on the condition.
-                If a.DataFileType <> 3 Then a.BadBlockMaxByPart = False : a.SwBitByPart = False
+                If a.DataFileType <> gDataFileType.SmtImage Then a.BadBlockMaxByPart = False : a.SwBitByPart = False
 
                 ' Exact app-name matches override the UID and ID-stop defaults set earlier. This
                 ' block must stay last.
