@@ -12,9 +12,9 @@ Partial Friend Class ClassFlash
 #Region "量产"
 
     Friend Function CalcPar(ByRef mPar As UP2013Module.ModuleDLL.gPartStructure, ByVal SelectArea() As Boolean) As Boolean
-        Dim mdStr As String
+        Dim parFile As String
         Dim tmpSize As Long
-        Dim mdStrMax As Integer
+        Dim maxPartCount As Integer
 
         Try
 
@@ -37,34 +37,34 @@ Partial Friend Class ClassFlash
 
             For k = 0 To UBound(mDev.SizeNand)
                 If Not SelectArea(k) Then Continue For
-                mdStr = mOpt.BufferPath & "\Buffer" & k.ToString & ".par"
+                parFile = mOpt.BufferPath & "\Buffer" & k.ToString & ".par"
                 ' A selected area with no .par file is skipped and keeps its zeroed entries.
-                If Not File.Exists(mdStr) Then Continue For
+                If Not File.Exists(parFile) Then Continue For
 
 
-                Dim PN() As String = File.ReadAllLines(mdStr)
-                If PN.Length = 0 Then
+                Dim parLines() As String = File.ReadAllLines(parFile)
+                If parLines.Length = 0 Then
                     ReportError("分区表错误", "分区表格式错误" & k & "!")
                     Return False
                 End If
 
-                Dim SPN() As String = Split(PN(0), ",")
-                Dim mdStrEnd As Integer = PN.Length - 1
+                Dim parFields() As String = Split(parLines(0), ",")
+                Dim partCount As Integer = parLines.Length - 1
                 ' ReDim Preserve can only grow the last dimension, so all five areas share one
                 ' partition width, the largest row count seen so far. Earlier areas keep their
                 ' rows, and unused slots stay zero.
-                If mdStrEnd > mdStrMax Then
-                    ReDim Preserve mPar.ParAddrFile(4, mdStrEnd)
-                    ReDim Preserve mPar.ParAddrCard(4, mdStrEnd)
-                    ReDim Preserve mPar.ParAddrChip(4, mdStrEnd)
-                    ReDim Preserve mPar.ParSize(4, mdStrEnd)
-                    ReDim Preserve mPar.ParCheckSum(4, mdStrEnd)
-                    mdStrMax = mdStrEnd
+                If partCount > maxPartCount Then
+                    ReDim Preserve mPar.ParAddrFile(4, partCount)
+                    ReDim Preserve mPar.ParAddrCard(4, partCount)
+                    ReDim Preserve mPar.ParAddrChip(4, partCount)
+                    ReDim Preserve mPar.ParSize(4, partCount)
+                    ReDim Preserve mPar.ParCheckSum(4, partCount)
+                    maxPartCount = partCount
                 End If
 
 
                 ' A header-only file counts as one empty partition of size 0.
-                If mdStrEnd = 0 Then
+                If partCount = 0 Then
                     mPar.ParAddrFile(k, 0) = 0
                     mPar.ParAddrCard(k, 0) = 0
                     mPar.ParAddrChip(k, 0) = 0
@@ -75,18 +75,18 @@ Partial Friend Class ClassFlash
                     mParCountArea(k) = 1
                 Else
                     mPar.DataSize(k) = 0
-                    For i = 0 To mdStrEnd - 1
-                        SPN = Split(PN(i + 1), ",")
+                    For i = 0 To partCount - 1
+                        parFields = Split(parLines(i + 1), ",")
                         ' Rows without exactly five fields are skipped and left as zeros.
-                        If SPN.Length = 5 Then
+                        If parFields.Length = 5 Then
                             ' CLng with "&h" reads the field as hex, so "1000" gives 4096. A field
                             ' that is not valid hex throws.
-                            mPar.ParAddrFile(k, i) = CLng("&h" & SPN(0))
-                            mPar.ParAddrCard(k, i) = CLng("&h" & SPN(1))
-                            mPar.ParAddrChip(k, i) = CLng("&h" & SPN(2))
-                            mPar.ParSize(k, i) = CLng("&h" & SPN(3))
+                            mPar.ParAddrFile(k, i) = CLng("&h" & parFields(0))
+                            mPar.ParAddrCard(k, i) = CLng("&h" & parFields(1))
+                            mPar.ParAddrChip(k, i) = CLng("&h" & parFields(2))
+                            mPar.ParSize(k, i) = CLng("&h" & parFields(3))
                             mPar.DataSize(k) += mPar.ParSize(k, i)
-                            mPar.ParCheckSum(k, i) = CLng("&h" & SPN(4))
+                            mPar.ParCheckSum(k, i) = CLng("&h" & parFields(4))
                             '00,ff,01
                             If mPar.ParCheckSum(k, i) = 0 Then
                                 mParData00FF01(k, i) = 0
@@ -99,7 +99,7 @@ Partial Friend Class ClassFlash
                     Next i
                     ' An area whose partitions all have size 0 is rejected.
                     If mPar.DataSize(k) = 0 Then
-                        ReportError("分区表错误", "解析分区表" & k.ToString & "错误[ECP3]! max=" & mdStrEnd.ToString)
+                        ReportError("分区表错误", "解析分区表" & k.ToString & "错误[ECP3]! max=" & partCount.ToString)
                         Return False
                     End If
 
@@ -107,11 +107,11 @@ Partial Friend Class ClassFlash
                     ' Header fields are reused here. Field 5 must equal the sum of all partition
                     ' checksums. A non-empty field 3 sets ParType, which is shared by all areas,
                     ' so the last selected area with a value wins.
-                    SPN = Split(PN(0), ",")
-                    If SPN.Length = 5 Then
-                        Dim fsum As Long = CLng("&H" & SPN(4))
+                    parFields = Split(parLines(0), ",")
+                    If parFields.Length = 5 Then
+                        Dim fsum As Long = CLng("&H" & parFields(4))
                         tmpSize = 0
-                        For i = 0 To mdStrEnd - 1
+                        For i = 0 To partCount - 1
                             tmpSize += mPar.ParCheckSum(k, i)
                         Next
                         If tmpSize <> fsum Then
@@ -119,7 +119,7 @@ Partial Friend Class ClassFlash
                             Return False
                         End If
                         mPar.AreaCheckSum(k) = fsum
-                        If SPN(2) <> "" Then mPar.ParType = SPN(2)
+                        If parFields(2) <> "" Then mPar.ParType = parFields(2)
                     Else
                         ReportError("分区表错误", "解析分区表" & k & "错误[ECP02]!")
                         Return False
