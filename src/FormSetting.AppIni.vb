@@ -83,7 +83,7 @@ Partial Public Class FormSetting
             CheckBoxProgramVerify.Text = "逐块校验"
             ' In these views, per-block verify is not read back from ProgramVerify. It is set from
             ' SkipBadBlockMode, and mode 2 clears it.
-            If mAppIni.SkipBadBlockMode = 2 Then CheckBoxProgramVerify.Checked = False Else CheckBoxProgramVerify.Checked = True
+            If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then CheckBoxProgramVerify.Checked = False Else CheckBoxProgramVerify.Checked = True
             ' When an image is loaded and VerifyA is set, the final verify is shown as on even if
             ' the saved Verify is off.
             If mOpt.ImageName <> "" And mAppIni.Verify = False And mAppIni.VerifyA Then CheckBoxVerify.Checked = True
@@ -117,7 +117,7 @@ Partial Public Class FormSetting
                 CheckBoxProgram.Checked = True
                 ' With SkipBadBlockMode 2 the bad-block check and the second box are cleared.
                 ' CheckAppIni also stops requiring a bad-block check in mode 2.
-                If mAppIni.SkipBadBlockMode = 2 Then
+                If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                     CheckBoxCheckBadBlock.Checked = False
                     CheckBoxCheckBadBlockByOne.Enabled = False
                     CheckBoxProgramVerify.Checked = False
@@ -129,7 +129,7 @@ Partial Public Class FormSetting
             Else
                 CheckBoxProgram.Text = "编程"
                 CheckBoxProgramVerify.Text = "逐块校验"
-                If mAppIni.SkipBadBlockMode = 2 Then
+                If mAppIni.SkipBadBlockMode = gBadBlockMode.Hardcopy Then
                     CheckBoxCheckBadBlock.Checked = False
                     CheckBoxCheckBadBlockByOne.Enabled = False
                     CheckBoxProgramVerify.Checked = False
@@ -414,10 +414,10 @@ Partial Public Class FormSetting
         ' This reads the stored SkipBadBlockMode, not the current selection in
         ' ComboBoxSkipBadBlockMode. Unless the mode is 2, programming needs a bad-block check
         ' either up front or during erase.
-        If s = "" AndAlso (CheckBoxProgram.Checked And mAppIni.SkipBadBlockMode <> 2) AndAlso (CheckBoxCheckBadBlock.Checked = False And CheckBoxEraseCheckBadBlock.Checked = False) Then
+        If s = "" AndAlso (CheckBoxProgram.Checked And mAppIni.SkipBadBlockMode <> gBadBlockMode.Hardcopy) AndAlso (CheckBoxCheckBadBlock.Checked = False And CheckBoxEraseCheckBadBlock.Checked = False) Then
             s = "设置错误在 [" & CheckBoxProgram.Text & "]！" & vbNewLine & "没有选择【检测坏块】！" & vbNewLine & "请重新选择..."
         End If
-        If s = "" AndAlso (CheckBoxVerify.Checked And mAppIni.SkipBadBlockMode <> 2) AndAlso (CheckBoxCheckBadBlock.Checked = False And CheckBoxEraseCheckBadBlock.Checked = False) Then
+        If s = "" AndAlso (CheckBoxVerify.Checked And mAppIni.SkipBadBlockMode <> gBadBlockMode.Hardcopy) AndAlso (CheckBoxCheckBadBlock.Checked = False And CheckBoxEraseCheckBadBlock.Checked = False) Then
             s = "设置错误在 [" & CheckBoxVerify.Text & "]！" & vbNewLine & "没有选择【检测坏块】！" & vbNewLine & "请重新选择..."
         End If
         If s <> "" Then
